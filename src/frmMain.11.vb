@@ -553,24 +553,24 @@ Partial Public Class frmMain
     ''' <summary>
     ''' Any error while loading departments is swallowed, so leaving the field raises nothing.
     ''' </summary>
-    Private Sub txtDestDatabase_Leave(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub txtDestDatabase_Leave(ByVal sender As Object, ByVal e As EventArgs) Handles txtDestDatabase.Leave
         Try
             LoadDepartments()
         Catch ex As Exception
         End Try
     End Sub
 
-    Private Sub btnImageBrowse_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnImageBrowse_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnImageBrowse.Click
         If Me.dlgFolder.ShowDialog = Windows.Forms.DialogResult.OK Then
             txtSrcImages.Text = dlgFolder.SelectedPath
         End If
     End Sub
 
-    Private Sub RadioButton1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub RadioButton1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RadioButton1.CheckedChanged
 
     End Sub
 
-    Private Sub btnSrcFile_Click(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub btnSrcFile_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnSrcFile.Click
         If dlgFile.ShowDialog = Windows.Forms.DialogResult.OK Then
             ' SafeFileName holds only the file name, without its folder.
             txtSrcDatabase.Text = dlgFile.SafeFileName

@@ -99,5 +99,97 @@ Partial Public Class frmMain
 
 #End Region
 
+#Region "Run"
+
+    ''' <summary>
+    ''' The run log beside the program; every run appends to it.
+    ''' </summary>
+    Private ReadOnly mLogFile As String = IO.Path.Combine(Application.StartupPath, "MidaTra.log")
+
+    ''' <summary>
+    ''' Runs the conversion chosen in the list. Its sub's parameters decide the connections: an
+    ''' OleDb source is the Access database named in txtSrcDatabase (a connection string is used as
+    ''' it is), any other source is ODBC; the destination is SQL Server, reached through OleDb where
+    ''' the sub takes an OleDbConnection. The status label tells whether the run finished, stopped
+    ''' or failed, and a failure leaves the program open.
+    ''' </summary>
+    Private Sub btnConvert_Click(ByVal sender As Object, ByVal e As EventArgs) Handles btnConvert.Click
+        Dim sConversion As String = lstConversions.Text
+        Dim conSrc As Common.DbConnection = Nothing
+        Dim conDest As Common.DbConnection = Nothing
+        Try
+            Dim method As Reflection.MethodInfo = Me.GetType().GetMethod(sConversion)
+            Dim params() As Reflection.ParameterInfo = method.GetParameters()
+            mLogWriter = New IO.StreamWriter(mLogFile, True)
+            If params(1).ParameterType Is GetType(OleDb.OleDbConnection) Then
+                conDest = New OleDb.OleDbConnection("Provider=SQLOLEDB;" & txtDestDatabase.Text)
+            Else
+                conDest = New SqlConnection(txtDestDatabase.Text)
+            End If
+            conDest.Open()
+            ConversionStorage.DataController.Database.ConnectionString = txtDestDatabase.Text
+            If params(0).ParameterType Is GetType(OleDb.OleDbConnection) Then
+                If txtSrcDatabase.Text.Contains("=") Then
+                    conSrc = New OleDb.OleDbConnection(txtSrcDatabase.Text)
+                Else
+                    conSrc = New OleDb.OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & txtSrcDatabase.Text)
+                End If
+            Else
+                conSrc = New OdbcConnection(txtSrcDatabase.Text)
+            End If
+            conSrc.Open()
+            mWarning = False
+            UpdateStatus("Running " & sConversion, True)
+            method.Invoke(Me, New Object() {conSrc, conDest})
+            If mWarning Then
+                UpdateStatus(sConversion & " stopped.", True)
+            Else
+                UpdateStatus(sConversion & " finished.", True)
+            End If
+        Catch ex As Exception
+            If TypeOf ex Is Reflection.TargetInvocationException Then ex = ex.InnerException
+            UpdateStatus(sConversion & " failed: " & ex.Message, mLogWriter IsNot Nothing)
+        Finally
+            If conSrc IsNot Nothing Then conSrc.Close()
+            If conDest IsNot Nothing Then conDest.Close()
+            If mLogWriter IsNot Nothing Then mLogWriter.Close()
+            mLogWriter = Nothing
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Appends a time-stamped line to the run log.
+    ''' </summary>
+    Private Sub WriteLogEntry(ByVal sMessage As String)
+        mLogWriter.WriteLine(Now.ToString("yyyy-MM-dd HH:mm:ss") & " " & sMessage)
+    End Sub
+
+    ''' <summary>
+    ''' Shows the message in the status label and lets the form repaint; bLog also writes it to
+    ''' the run log.
+    ''' </summary>
+    Private Sub UpdateStatus(ByVal sMessage As String, ByVal bLog As Boolean)
+        lblStatus.Text = sMessage
+        Application.DoEvents()
+        If bLog Then WriteLogEntry(sMessage)
+    End Sub
+
+    ''' <summary>
+    ''' Fills the department list with the departments of the destination in txtDestDatabase.
+    ''' </summary>
+    Private Sub LoadDepartments()
+        Dim conDest As New SqlConnection(txtDestDatabase.Text)
+        Dim cmd As New SqlCommand("SELECT DepartmentName FROM Departments ORDER BY DepartmentName", conDest)
+        conDest.Open()
+        Dim rdr As SqlDataReader = cmd.ExecuteReader()
+        cboDepartments.Items.Clear()
+        Do While rdr.Read
+            cboDepartments.Items.Add(rdr("DepartmentName"))
+        Loop
+        rdr.Close()
+        conDest.Close()
+    End Sub
+
+#End Region
 
 End Class

@@ -1,3 +1,6 @@
+' The tests drive Windows Forms, which under Mono takes one thread at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Drives frmMain as a user does: fills its boxes, picks a conversion and presses Convert.
 ''' </summary>

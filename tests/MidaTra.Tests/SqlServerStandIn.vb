@@ -14,6 +14,7 @@ Public Class SqlServerStandIn
     Public Shared ReadOnly Root As String = FindRoot()
     Private ReadOnly mServer As Process
     Private ReadOnly mPort As Integer
+    Private ReadOnly mData As String
 
     Public Sub New()
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
@@ -22,9 +23,9 @@ Public Class SqlServerStandIn
         listener.Stop()
         Dim configuration As String = New DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory).Parent.Name
         Dim server As String = Path.Combine(Root, "stubs", "SqlServer", "bin", configuration, "net10.0", "SqlServer.dll")
-        Dim data As String = Path.Combine(Path.GetTempPath(), "midatra-" & Guid.NewGuid().ToString("N"))
+        mData = Path.Combine(Path.GetTempPath(), "midatra-" & Guid.NewGuid().ToString("N"))
         Dim start As New ProcessStartInfo("dotnet", String.Format("""{0}"" --port {1} --data ""{2}"" --schema ""{3}""",
-                                          server, mPort, data, Path.Combine(Root, "src", "Schema.sql"))) With {
+                                          server, mPort, mData, Path.Combine(Root, "src", "Schema.sql"))) With {
             .UseShellExecute = False, .RedirectStandardOutput = True}
         mServer = Process.Start(start)
         Dim line As String
@@ -82,7 +83,9 @@ Public Class SqlServerStandIn
 
     Public Sub Dispose() Implements IDisposable.Dispose
         mServer.Kill()
+        mServer.WaitForExit()
         mServer.Dispose()
+        Directory.Delete(mData, True)
     End Sub
 
 End Class

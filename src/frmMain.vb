@@ -104,7 +104,7 @@ Partial Public Class frmMain
     ''' <summary>
     ''' The run log beside the program; every run appends to it.
     ''' </summary>
-    Private ReadOnly mLogFile As String = IO.Path.Combine(Application.StartupPath, "MidaTra.log")
+    Private ReadOnly mLogFile As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "MidaTra.log")
 
     ''' <summary>
     ''' Runs the conversion chosen in the list. Its sub's parameters decide the connections: an

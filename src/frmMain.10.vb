@@ -201,7 +201,7 @@ Partial Public Class frmMain
                                                 "[CreateDateTime], [CreatorID], [LastModDateTime]) " & _
                          "VALUES ('" & _
                                     SqlSafe(strDocumentNumber) & "', " & _
-                                    lngDocTypeID & ", '" & _
+                                    GetDepartmentID(conDest, strDept) & ", '" & _
                                     strRecordDate & "', '" & _
                                     Now.ToShortDateString & " " & _
                                     Now.ToLongTimeString & "', " & _

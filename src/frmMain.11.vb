@@ -205,6 +205,7 @@ Partial Public Class frmMain
                 sDocDate = dtDocDate.ToShortDateString
 
                 sDeptName = cboDepartments.Text
+                iDeptID = GetDepartmentID(conDest, sDeptName)
                 sSQL = "INSERT INTO Documents ([DocNumber], [DepartmentID], [RecordDateTime], [CreateDateTime], [CreatorID], [LastModDateTime]) " & _
                     "VALUES ('" & SqlSafe(sSearchNumber) & "', " & _
                     iDeptID & ", '" & _
@@ -503,6 +504,17 @@ Partial Public Class frmMain
         End If
 
         For Each filSource As IO.FileInfo In dirSource.GetFiles("*.*", CType(CInt(sSearchOption), IO.SearchOption))
+            ' A page file is named <DocNumber>-<page, four digits>.tif and keeps its name in the
+            ' document's folder, <department>\yyyy\MMM\dd of its record date.
+            sRealFileName = filSource.Name
+            sImageFileName = sRealFileName
+            sDocNumber = IO.Path.GetFileNameWithoutExtension(sRealFileName)
+            iPage = Val(Mid(sDocNumber, InStrRev(sDocNumber, "-") + 1))
+            If InStrRev(sDocNumber, "-") > 0 Then sDocNumber = Strings.Left(sDocNumber, InStrRev(sDocNumber, "-") - 1)
+            iDocID = GetDocID(conDest, sDocNumber, iDeptID)
+            sTargetPath = sDeptName & "\" & Format(GetRecordDate(conDest, iDocID), "yyyy\\MMM\\dd")
+            sTargetFolder = sResourcePath & sTargetPath
+            If Not IO.Directory.Exists(sTargetFolder) Then IO.Directory.CreateDirectory(sTargetFolder)
 
             If IO.File.Exists(filSource.FullName) Then
                 If radCopy.Checked Then

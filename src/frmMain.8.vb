@@ -409,6 +409,7 @@ Partial Public Class frmMain
             If Not (File.Exists(strSrcImages & "\" & strTxtFile)) Then
                 oFile.CopyTo(strSrcImages & "\" & strTxtFile)
             End If
+            File.WriteAllText(strSrcImages & "schema.ini", strDefFile)
 
             strSql = "SELECT * FROM " & strTxtFile & ""
             cmdSrc.CommandText = strSql

@@ -70,6 +70,7 @@ Partial Public Class frmMain
         Dim intFileSize As Integer = 0
 
         cmdQuery.Connection = conSrc
+        strConnectString = txtDestDatabase.Text
         conConversionDB.ConnectionString = strConnectString
 
         conConversionDB.Open()

@@ -182,8 +182,8 @@ Partial Public Class frmMain
                 If IsNumeric(sStartPage) Then iPage = Val(sStartPage & "")
                 If IsNumeric(sEndPage) Then iActualPageCount = Val(sEndPage & "")
             Else
-                ' sStartPage is still "" on this branch, so iPage and iActualPageCount stay 0 for
-                ' single-page records.
+                ' A single-page record starts at Page, and iPage and iActualPageCount both take it.
+                sStartPage = sPage
                 If IsNumeric(sStartPage) Then iPage = Val(sStartPage & "") : iActualPageCount = iPage
             End If
 

@@ -433,6 +433,7 @@ Partial Public Class frmMain
                     'add instrument
                     Dim docInstrument = New Instrument() With {.Name = sInsCode, .Code = sInsCode, .BookTypeID = 0, .Party1 = String.Empty, .Party2 = String.Empty}
                     ConversionStorage.DataController.Instruments.StoreInstrument(docInstrument)
+                    iInstrumentID = GetInstIDByCode(conDest, sInsCode)
                     WriteLogEntry(String.Concat(sDocNumFinal, "> Instrument not found. Added new instrument using code ", sInsCode, " for the name and code fields."))
                 End If
                 Dim sBook As String = String.Empty

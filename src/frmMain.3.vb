@@ -519,7 +519,7 @@ Partial Public Class frmMain
                 dirtyFields.Add(retItem)
 
 
-                docID = GetDocID(conDest, docNumber)
+                docID = GetDocID(conDest, docNumber, departmentId)
 
                 strFieldName = "Name"
                 prtyName = String.Empty

@@ -188,9 +188,8 @@ Partial Public Class frmMain
             ' instrument are created here.
             If lngDocID = 0 Then
 
-                ' New documents are stored with a record date of 1/1/1900, not the filing's
-                ' DateFiled.
-                strRecordDate = DateValue("1/1/1900").ToShortDateString
+                ' New documents are stored with the filing's record date, the one looked up above.
+                strRecordDate = dtmRecorded.ToShortDateString
 
                 ' Read from the form for each document; it becomes the DepartmentID value of the
                 ' insert.

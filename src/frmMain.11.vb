@@ -151,9 +151,10 @@ Partial Public Class frmMain
             ' "20010315000001234". Apostrophes are stripped from FeeNum first.
             sSearchNumber = sYear.PadLeft(4, "0") & sMmdd.PadLeft(4, "0") & sFileNumber.PadLeft(9, "0")
 
-            dtDocDate = CDate(rdr("DateFiled"))
+            If Not IsDBNull(rdr("DateFiled")) Then dtDocDate = CDate(rdr("DateFiled")) Else dtDocDate = DateValue("1/1/1900")
             ' SQL Server datetime cannot hold years before 1753, so those dates fall back to
-            ' 1/1/1900. Dates with a year after the current one fall back the same way.
+            ' 1/1/1900, as does a missing DateFiled. Dates with a year after the current one fall
+            ' back the same way.
             If Year(dtDocDate) < 1753 Or Year(dtDocDate) > Year(Now) Or Not IsDate(dtDocDate) Then dtDocDate = DateValue("1/1/1900")
             iDocID = GetDocID(conDest, sSearchNumber, dtDocDate)
 
@@ -201,7 +202,7 @@ Partial Public Class frmMain
             ' owner.
             If iDocID = 0 Then
                 ' need to insert a document here since there's no data in the values. ----------------
-                dtDocDate = DateValue("1/1/1900")
+                ' It takes the filing's date, the one looked up above.
                 sDocDate = dtDocDate.ToShortDateString
 
                 sDeptName = cboDepartments.Text

@@ -263,7 +263,7 @@ Partial Public Class frmMain
                 ' cmdSrc2 is reused for every row, so old parameters must be cleared or they
                 ' accumulate. OLE DB binds "?" by position, so the parameter name has no effect.
                 cmdSrc2.Parameters.Clear()
-                cmdSrc2.Parameters.AddWithValue("?", sDocNumFinal)
+                cmdSrc2.Parameters.AddWithValue("?", MyReader.Item(sDocNumField))
                 ' The same adapter is pointed at the notes command. The main loop reads through
                 ' MyReader, not the adapter, so the loop is unaffected.
                 ds.SelectCommand = cmdSrc2
@@ -378,12 +378,13 @@ Partial Public Class frmMain
                     .ReceiptID = iReceiptID
                     }
                 documents.Add(docDocument)
-                ' A failed store is logged rather than rethrown, so the run goes on to the next
-                ' steps.
+                ' A failed store is logged rather than rethrown, and the run goes on with the next
+                ' row, so nothing is linked to another document.
                 Try
                     ConversionStorage.DataController.Documents.StoreDocument(docDocument)
                 Catch ex As Exception
                     WriteLogEntry(String.Concat(sDocNumFinal, "> exception occurred writing document: ", ex.Message))
+                    Continue While
                 End Try
                 Dim iDocumentID As Integer = 0
                 sSql = "SELECT IDENT_CURRENT('Documents')"

@@ -185,12 +185,13 @@ Partial Public Class frmMain
             strFullFileNumber = strYearFiled.PadLeft(4, "0"c) & _
                 strMmddFiled.PadLeft(4, "0"c) & strFeeNum.PadLeft(9, "0"c)
 
+            'Get DocID
+            intDocumentID = modConversion.GetDocID(conDest, strFullFileNumber, dateDocRecorded)
+
             'Legal:Only searches for criteria of Record Date and FeeNum 
             'Note: Added confirmation of year greater than 1752
-            If IsDate(dateDocRecorded) = True AndAlso Year(dateDocRecorded) > 1752 Then
-
-                'Get DocID
-                intDocumentID = modConversion.GetDocID(conDest, strFullFileNumber, dateDocRecorded)
+            ' A name record whose document is not in the destination stores no legals; it is logged.
+            If IsDate(dateDocRecorded) = True AndAlso Year(dateDocRecorded) > 1752 AndAlso intDocumentID > 0 Then
 
                 ' Positions are read in column order, 1 to 15, and that order decides the result.
                 ' For example, Name1 "LOT 4" type 5, Name2 "BLK 2" type 0, Name3 "PARCEL A" type 9
@@ -204,12 +205,12 @@ Partial Public Class frmMain
 
                     ' The tenth position is the exception. Its text comes from the Names0 column
                     ' while its type still comes from NameType10, so the column name cannot be
-                    ' built from the counter here. Unlike the other positions, only the text
-                    ' column is tested for null before its type is read.
+                    ' built from the counter here. As at the other positions, both the text and
+                    ' its type must be non-null.
                     If intNameCounter = 10 Then
                         strNameCounter = "Names0"
 
-                        If IsDBNull(rdrSrc(strNameCounter)) = False Then
+                        If IsDBNull(rdrSrc(strNameCounter)) = False AndAlso IsDBNull(rdrSrc("NameType10")) = False Then
 
                             Select Case rdrSrc.Item("NameType10")
 

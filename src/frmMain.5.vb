@@ -148,10 +148,10 @@ Partial Public Class frmMain
                 strNameColAttrib = strNameCol & "Type" & i.ToString
 
                 ' Position 10 does not follow the NameN pattern. Its name is read from "Names0",
-                ' while its type still comes from "NameType10".
+                ' while its type still comes from "NameType10"; a name without a type is skipped.
                 If i = 10 Then
                     strNameColName = "Names0"
-                    If Not IsDBNull(drSrc(strNameColName)) Then
+                    If Not IsDBNull(drSrc(strNameColName)) AndAlso Not IsDBNull(drSrc("NameType10")) Then
                         ' The type is compared as text. A value that matches none of the cases
                         ' drops the name for this row.
                         Select Case drSrc("NameType10")

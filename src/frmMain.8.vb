@@ -56,7 +56,7 @@ Partial Public Class frmMain
                     WriteLogEntry("Invalid zip code " & strZip & " for " & strCustName)
                 End If
             End If
-            strCustCode = Trim(drSrc.Item("CustCode")) & ""
+            strCustCode = Trim(drSrc.Item("CustCode") & "")
             UpdateStatus("Converting customer " & strCustName, False)
 
             strSql = "INSERT INTO Customers ([Name], [Address1], [Address2], [City], [State], [Zip], " & _
@@ -220,7 +220,7 @@ Partial Public Class frmMain
         drSrc = cmdSrc.ExecuteReader()
 
         While drSrc.Read
-            strDocNumber = Trim(drSrc.Item("DocNumber")) & ""
+            strDocNumber = Trim(drSrc.Item("DocNumber") & "")
             If IsNumeric(strDocNumber) Then
                 Dim lVal As Double = Val(strDocNumber & "")
                 strDocNumber = lVal.ToString()
@@ -288,7 +288,7 @@ Partial Public Class frmMain
         drSrc = cmdSrc.ExecuteReader()
 
         While drSrc.Read
-            strDocNumber = Trim(drSrc.Item("DocNumber")) & ""
+            strDocNumber = Trim(drSrc.Item("DocNumber") & "")
             If IsNumeric(strDocNumber) Then
                 Dim lVal As Double = Val(strDocNumber & "")
                 strDocNumber = lVal.ToString()
@@ -311,6 +311,7 @@ Partial Public Class frmMain
                 End If
             End If
         End While
+        drSrc.Close()
 
         cmdDest.Dispose()
         cmdSrc.Dispose()
@@ -415,6 +416,8 @@ Partial Public Class frmMain
             cmdSrc.CommandText = strSql
 
             adpt.SelectCommand = cmdSrc
+            ' The table holds this index file's rows alone.
+            tbl.Clear()
             adpt.Fill(tbl)
 
             For Each row In tbl.Rows
@@ -440,6 +443,9 @@ Partial Public Class frmMain
                     ' Created is expected as eight digits, yyyymmdd; "20050314" becomes
                     ' "2005-03-14" before DateValue parses it.
                     strCreated = Strings.Left(strCreated, 4) & "-" & strCreated.Substring(4, 2) & "-" & Strings.Right(strCreated, 2)
+                Else
+                    ' A row with no Created date takes 1/1/1900, as missing dates do elsewhere.
+                    strCreated = "1900-01-01"
                 End If
                 dCreated = DateValue(strCreated)
                 ' Each "\\" in the format yields a literal backslash and MMM is the current

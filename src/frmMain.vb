@@ -87,7 +87,7 @@ Partial Public Class frmMain
             Try
                 cmdDest.ExecuteNonQuery()
             Catch ex As Exception
-
+                WriteLogEntry("Subdivision " & sSubDescription & "> " & ex.Message)
             End Try
 
         Loop

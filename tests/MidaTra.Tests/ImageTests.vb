@@ -68,6 +68,16 @@ Public Class ImageTests
     End Sub
 
     <Fact>
+    Public Sub PagesNumberOnAcrossIndexFilesAndARowWithNoCreatedDateTakes1900()
+        AddPages("P1.TIF", "P2.TIF")
+        File.WriteAllLines(Path.Combine(mSource, "A1B.000"), {IndexLine("100", "20030715", "P1.TIF")})
+        File.WriteAllLines(Path.Combine(mSource, "C2D.000"), {IndexLine("100", "", "P2.TIF")})
+        Assert.Equal("ConvertImagesQuateVex finished.", Convert("ConvertImagesQuateVex", "radCopy"))
+        Assert.Equal({"100-0001.tif|1", "100-0002.tif|2"}, SqlServerStandIn.Rows(mDatabase, "SELECT FileName, PageNumber FROM Images ORDER BY PageNumber"))
+        Assert.Equal({"Recording\1900\Jan\01", "Recording\2003\Jul\15"}, SqlServerStandIn.Rows(mDatabase, "SELECT RelativePath FROM Images ORDER BY RelativePath"))
+    End Sub
+
+    <Fact>
     Public Sub PagesAreCopiedIntoTheFolderOfTheirDocumentsRecordDay()
         AddPages("100-0001.tif", "100-0002.tif", "200-0001.tif")
         Assert.Equal("ConvertImages finished.", Convert("ConvertImages", "radCopy"))

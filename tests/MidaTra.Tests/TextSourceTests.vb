@@ -65,20 +65,22 @@ Public Class TextSourceTests
     Public Sub RepeatedRelationsLinkOnceAndAMissingMainDocumentIsLogged()
         AddDocuments()
         Dim status = Convert("ConvertRelatedDocs", "rcxrf.txt", "DocNumber,RelatedDocNum",
-                             "000123,000124", "000123,000124", "000123,000777", "000555,000123")
+                             "000123,000124", "000123,000124", "000123,000777", "000555,000123", ",000124")
         Assert.Equal("ConvertRelatedDocs finished.", status)
         Assert.Equal({"2|1|", "0|1|777"}, SqlServerStandIn.Rows(mDatabase, "SELECT RelatedDocID, DocID, RelatedDocNumber FROM RelatedDocs"))
         Assert.Contains("DocNumber 555 no document found for related doc .", Log())
+        Assert.Contains("DocNumber  no document found for related doc .", Log())
     End Sub
 
     <Fact>
     Public Sub ParcelsAttachOnceAndOnlyWhenNumeric()
         AddDocuments()
         Dim status = Convert("ConvertAssessorNumbers", "rcpcl.txt", "DocNumber,Parcel",
-                             "000123,12-345", "000123,12-345", "000123,A12", "000124,0", "000998,77")
+                             "000123,12-345", "000123,12-345", "000123,A12", "000124,0", "000998,77", ",55")
         Assert.Equal("ConvertAssessorNumbers finished.", status)
         Assert.Equal({"1|12-345|False"}, SqlServerStandIn.Rows(mDatabase, "SELECT DocID, AssessorNumber, FromReceipt FROM AssessorNumbers"))
         Assert.Contains("DocNumber 998 no document found for parcel 77.", Log())
+        Assert.Contains("DocNumber  no document found for parcel 55.", Log())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

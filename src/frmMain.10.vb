@@ -545,6 +545,7 @@ Partial Public Class frmMain
             End If
 
         Loop
+        dtrPages.Close()
 
         cmdDest.Dispose()
         cmdSrc.Dispose()

@@ -164,11 +164,11 @@ Partial Public Class frmMain
             sBook = Trim(rdr("Book"))
             sPage = Trim(rdr("Page"))
             sPage = sPage.Replace(",", "")
-            sStartPage = "" : sEndPage = ""
+            sStartPage = "" : sEndPage = "" : sSourceFolder = ""
             iPage = 0 : iActualPageCount = 0
 
             ' Only multi-page records parse a range. For Page "12-14", sStartPage is "12" and
-            ' sEndPage is "14", so iPage is 12 and iActualPageCount is 14.
+            ' sEndPage is "14", so iPage is 12 and iActualPageCount is 3.
             If iPageCount > 1 Then
                 ' image file name data goes from page number -----------------------------------------------
                 ' (sStartPage) to talvotec filename (sEndPage) which is YYYYMMDD-###.TIF
@@ -181,11 +181,11 @@ Partial Public Class frmMain
                 End If
 
                 If IsNumeric(sStartPage) Then iPage = Val(sStartPage & "")
-                If IsNumeric(sEndPage) Then iActualPageCount = Val(sEndPage & "")
+                If IsNumeric(sEndPage) Then iActualPageCount = Val(sEndPage & "") - iPage + 1
             Else
-                ' A single-page record starts at Page, and iPage and iActualPageCount both take it.
+                ' A single-page record starts at Page and has one page.
                 sStartPage = sPage
-                If IsNumeric(sStartPage) Then iPage = Val(sStartPage & "") : iActualPageCount = iPage
+                If IsNumeric(sStartPage) Then iPage = Val(sStartPage & "") : iActualPageCount = 1
             End If
 
             sPageNumber = sBook & " " & sPage
@@ -314,7 +314,7 @@ Partial Public Class frmMain
                 iCount = 0
 
                 ' After this block the page loop runs up to iActualPageCount. With Qty 3 and Page
-                ' "12-14", the log reports 11 more images and 14 page names are tried.
+                ' "12-14", nothing is logged and 3 page names are tried.
                 If iPageCount < iActualPageCount Then
                     WriteLogEntry(sSearchNumber & " has " & (iActualPageCount - iPageCount) & " more images than indicated in the database.")
                     iPageCount = iActualPageCount
@@ -412,6 +412,7 @@ Partial Public Class frmMain
 
         End While
 
+        rdr.Close()
         ad.Dispose()
         adInstr.Dispose()
         adImages.Dispose()

@@ -161,6 +161,7 @@ Partial Public Class frmMain
         cmdQuery.Dispose()
         cmdInsert2.Dispose()
         cmdInsert.Dispose()
+        conConversionDB.Close()
 
     End Sub
 
@@ -475,7 +476,7 @@ Partial Public Class frmMain
                     Try
                         DataController.Parties.StoreParty(partyRecord)
                     Catch exGrantor As Exception
-                        WriteLogEntry(docNumber & "> exception occurred writing grantor record: " & partyRecord.PartyName)
+                        WriteLogEntry(docNumber & "> exception occurred writing grantor record: " & partyRecord.PartyName & ": " & exGrantor.Message)
                     Finally
                         mLogWriter.Flush()
                     End Try
@@ -570,7 +571,7 @@ Partial Public Class frmMain
                     Try
                         DataController.Parties.StoreParty(partyRecord)
                     Catch exGrantee As Exception
-                        WriteLogEntry(docNumber & "> exception occurred writing party record: " & partyRecord.PartyName)
+                        WriteLogEntry(docNumber & "> exception occurred writing party record: " & partyRecord.PartyName & ": " & exGrantee.Message)
                     Finally
                         mLogWriter.Flush()
                     End Try

@@ -1063,6 +1063,7 @@ Partial Public Class frmMain
         End While
 
         ' free up resources
+        dr.Close()
         cmdSrc.Dispose()
         cmdCheck.Dispose()
         cmdDest.Dispose()

@@ -168,20 +168,22 @@ Partial Public Class frmMain
             ' A zero party ID is treated as no grantee for this document and record number; the
             ' row is logged, not inserted.
             If lPartyID <> 0 Then
-                ' A row whose street lines, city and state are all blank inserts nothing.
+                ' A row whose street lines, city and state are all blank, or whose zip is blank or
+                ' the placeholder 00000-0000, inserts nothing.
                 If (strAddress1 & strAddress2 & _
                     strCity & strState <> "") And _
-                    (strZip <> "" Or strZip <> "00000-0000") Then
+                    (strZip <> "" And strZip <> "00000-0000") Then
                     strSql = "INSERT INTO PartyAddresses ([PartyID], [Address1], [Address2], [City], [State], " & _
                              "[Zip]) " & _
                              "VALUES (" & lPartyID & ", '" & SqlSafe(strAddress1) & "', '" & _
                              SqlSafe(strAddress2) & "', '" & SqlSafe(strCity) & "', '" & SqlSafe(strState) & _
                              "', '" & SqlSafe(strZip) & "')"
                     cmdDest.CommandText = strSql
-                    ' An insert failure is discarded without a log entry and the loop moves on.
+                    ' An insert failure is logged and the loop moves on.
                     Try
                         cmdDest.ExecuteNonQuery()
                     Catch ex As Exception
+                        WriteLogEntry("Document " & strDocNumber & "> " & ex.Message)
                     End Try
                 End If
             Else

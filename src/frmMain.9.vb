@@ -211,6 +211,7 @@ Partial Public Class frmMain
                 WriteLogEntry(Docnum & " no document found for image file " & DbDataReaderSrc.Item("SourceFileName") & " PageNo " & DbDataReaderSrc.Item("PageNo"))
             End If
         Loop
+        DbDataReaderSrc.Close()
 
         If chkSearch.Checked Then
             MoveLoc = 1

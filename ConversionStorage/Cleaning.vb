@@ -47,6 +47,7 @@ Public Class CleanedUpMarriageLicense
     Public Property AreApplicantsRelated As Boolean
     Public Property HowRelated As String
     Public Property IssuedByCounty As String
+    Public Property CeremonyCounty As String
     Public Property CeremonyCity As String
     Public Property CeremonyState As String
     Public Property ResidenceStreet As String
@@ -92,7 +93,7 @@ Public Class MarriageLicenseTextCleaner
     ''' "NONE" before it gets here.
     ''' </summary>
     Public Shared Function Clean(ByVal fields As List(Of DirtyFieldData)) As CleanedUpMarriageLicense
-        Dim license = CleanFields(Of CleanedUpMarriageLicense)(fields, "DocNumber", "LicenseNumber", "CeremonyCounty", "IssuedByCounty")
+        Dim license = CleanFields(Of CleanedUpMarriageLicense)(fields, "DocNumber", "LicenseNumber")
         license.AreApplicantsRelated = Not String.IsNullOrEmpty(license.HowRelated)
         Return license
     End Function

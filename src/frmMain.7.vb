@@ -255,7 +255,7 @@ Partial Public Class frmMain
                    .IssuedBy = 0,
                    .ApplicationDate = cleanLicense.ApplicationDate,
                    .IssuedByCounty = cleanLicense.IssuedByCounty,
-                   .CeremonyCounty = cleanLicense.IssuedByCounty,
+                   .CeremonyCounty = cleanLicense.CeremonyCounty,
                    .CeremonyType = cleanLicense.CeremonyType,
                    .RecordedDocID = 0,
                    .AreApplicantsRelated = cleanLicense.AreApplicantsRelated,

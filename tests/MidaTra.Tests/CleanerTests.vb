@@ -34,7 +34,7 @@ Public Class CleanerTests
             Field("CeremonyCounty", ConvertedDataType.String, "Dane"),
             Field("HowRelated", ConvertedDataType.String, "Cousin")})
         Assert.Equal("ML-7", license.LicenseNumber)
-        Assert.Equal("Dane", license.IssuedByCounty)
+        Assert.Equal("Dane", license.CeremonyCounty)
         Assert.True(license.AreApplicantsRelated)
 
         Dim unrelated = MarriageLicenseTextCleaner.Clean(New List(Of DirtyFieldData) From {Field("HowRelated", ConvertedDataType.String, "")})

@@ -393,7 +393,7 @@ Partial Public Class frmMain
                                 Try
                                     File.Copy(fi.FullName, strDestPath & "\" & strDocFile, True)
                                 Catch ex As Exception
-                                    WriteLogEntry("Overwriting file " & strDocFile)
+                                    WriteLogEntry("Overwriting file " & strDocFile & " failed: " & ex.Message)
                                 End Try
                             Else
                                 File.Copy(fi.FullName, strDestPath & "\" & strDocFile, True)
@@ -414,7 +414,7 @@ Partial Public Class frmMain
                                     ' find it again.
                                     File.Move(fi.FullName, strDestPath & "\" & strDocFile)
                                 Catch ex As Exception
-                                    WriteLogEntry(strDocFile & " image file already exists")
+                                    WriteLogEntry(strDocFile & " image file could not be moved: " & ex.Message)
                                 End Try
                             End If
                         End If
@@ -485,7 +485,7 @@ Partial Public Class frmMain
                                     Try
                                         File.Copy(fi.FullName, strDestPath & "\" & strDocFile, True)
                                     Catch ex As Exception
-                                        WriteLogEntry("Overwriting file " & strDocFile)
+                                        WriteLogEntry("Overwriting file " & strDocFile & " failed: " & ex.Message)
                                     End Try
                                 Else
                                     File.Copy(fi.FullName, strDestPath & "\" & strDocFile, True)
@@ -501,7 +501,7 @@ Partial Public Class frmMain
                                     Try
                                         File.Move(fi.FullName, strDestPath & "\" & strDocFile)
                                     Catch ex As Exception
-                                        WriteLogEntry(strDocFile & " image file already exists")
+                                        WriteLogEntry(strDocFile & " image file could not be moved: " & ex.Message)
                                     End Try
                                 End If
                             End If

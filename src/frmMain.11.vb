@@ -349,7 +349,8 @@ Partial Public Class frmMain
                                             ' file transfer info to destination.
                                             IO.File.Copy(filSource.FullName, sTargetFolder & "\" & sImageFileName, True)
                                         Catch ex As Exception
-                                            WriteLogEntry("Overwriting file " & sImageFileName)
+                                            WriteLogEntry("Overwriting file " & sImageFileName & " failed: " & ex.Message)
+                                            Exit For
                                         End Try
                                     Else
                                         IO.File.Copy(filSource.FullName, sTargetFolder & "\" & sImageFileName, True)
@@ -367,7 +368,8 @@ Partial Public Class frmMain
                                     Try
                                         IO.File.Move(filSource.FullName, sTargetFolder & "\" & sImageFileName)
                                     Catch ex As Exception
-                                        WriteLogEntry(sImageFileName & " image file already exists")
+                                        WriteLogEntry(sImageFileName & " image file could not be moved: " & ex.Message)
+                                        If Not IO.File.Exists(sTargetFolder & "\" & sImageFileName) Then Exit For
                                     End Try
 
                                 End If
@@ -525,7 +527,8 @@ Partial Public Class frmMain
                             ' file transfer info to destination.
                             IO.File.Copy(filSource.FullName, sTargetFolder & "\" & sRealFileName, True)
                         Catch ex As Exception
-                            WriteLogEntry("Overwriting file " & sRealFileName)
+                            WriteLogEntry("Overwriting file " & sRealFileName & " failed: " & ex.Message)
+                            Continue For
                         End Try
                     Else
                         IO.File.Copy(filSource.FullName, sTargetFolder & "\" & sRealFileName, True)
@@ -540,7 +543,8 @@ Partial Public Class frmMain
                     Try
                         IO.File.Move(filSource.FullName, sTargetFolder & "\" & sRealFileName)
                     Catch ex As Exception
-                        WriteLogEntry(sRealFileName & " image file already exists")
+                        WriteLogEntry(sRealFileName & " image file could not be moved: " & ex.Message)
+                        If Not IO.File.Exists(sTargetFolder & "\" & sRealFileName) Then Continue For
                     End Try
                 End If
             Else

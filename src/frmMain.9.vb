@@ -164,7 +164,8 @@ Partial Public Class frmMain
                                             'overwrites file if it already exists
                                             System.IO.File.Copy(fullImageFile1.FullName, ImageDestFile + "\" & fileName2, True)
                                         Catch ex As Exception
-                                            WriteLogEntry("Overwriting file " & fileName2)
+                                            WriteLogEntry("Overwriting file " & fileName2 & " failed: " & ex.Message)
+                                            Exit For
                                         End Try
                                     Else
                                         System.IO.File.Copy(fullImageFile1.FullName, ImageDestFile + "\" & fileName2, True)
@@ -181,15 +182,17 @@ Partial Public Class frmMain
                                         'moves the file into the destination folder
                                         System.IO.File.Move(fullImageFile1.FullName, ImageDestFile + "\" & fileName2)
                                     Catch ex As Exception
-                                        WriteLogEntry(fileName2 & " image file already exists")
+                                        WriteLogEntry(fileName2 & " image file could not be moved: " & ex.Message)
+                                        If Not System.IO.File.Exists(ImageDestFile + "\" & fileName2) Then Exit For
                                     End Try
                                 End If
                             Else
                                 WriteLogEntry(Docnum & "> File not found: " & fullImageFile1.FullName)
                             End If
 
-                            ' The image is registered even if the copy or move above failed or was
-                            ' skipped. RelativePath excludes the images root.
+                            ' A failed overwrite, or a failed move that left no target, registers
+                            ' nothing; an existing target that copy-skip or the move kept is
+                            ' registered. RelativePath excludes the images root.
                             Try
                                 Dim img = New ConversionStorage.Domain.Image()
                                 img.DocID = documentID

@@ -31,7 +31,7 @@ Partial Class frmMain
         Me.chkSearch = New System.Windows.Forms.CheckBox()
         Me.radCopy = New System.Windows.Forms.RadioButton()
         Me.radCopySkip = New System.Windows.Forms.RadioButton()
-        Me.RadioButton1 = New System.Windows.Forms.RadioButton()
+        Me.radMove = New System.Windows.Forms.RadioButton()
         Me.lstConversions = New System.Windows.Forms.ListBox()
         Me.btnConvert = New System.Windows.Forms.Button()
         Me.lblStatus = New System.Windows.Forms.Label()
@@ -109,13 +109,13 @@ Partial Class frmMain
         Me.radCopySkip.TabIndex = 8
         Me.radCopySkip.Text = "Copy, skip existing"
         '
-        'RadioButton1
+        'radMove
         '
-        Me.RadioButton1.Location = New System.Drawing.Point(244, 150)
-        Me.RadioButton1.Name = "RadioButton1"
-        Me.RadioButton1.Size = New System.Drawing.Size(80, 20)
-        Me.RadioButton1.TabIndex = 9
-        Me.RadioButton1.Text = "Move"
+        Me.radMove.Location = New System.Drawing.Point(244, 150)
+        Me.radMove.Name = "radMove"
+        Me.radMove.Size = New System.Drawing.Size(80, 20)
+        Me.radMove.TabIndex = 9
+        Me.radMove.Text = "Move"
         '
         'lstConversions
         '
@@ -156,7 +156,7 @@ Partial Class frmMain
         Me.Controls.Add(Me.chkSearch)
         Me.Controls.Add(Me.radCopy)
         Me.Controls.Add(Me.radCopySkip)
-        Me.Controls.Add(Me.RadioButton1)
+        Me.Controls.Add(Me.radMove)
         Me.Controls.Add(Me.lstConversions)
         Me.Controls.Add(Me.btnConvert)
         Me.Controls.Add(Me.lblStatus)
@@ -170,7 +170,7 @@ Partial Class frmMain
     Friend WithEvents txtDestDatabase As System.Windows.Forms.TextBox
     Friend WithEvents btnSrcFile As System.Windows.Forms.Button
     Friend WithEvents btnImageBrowse As System.Windows.Forms.Button
-    Friend WithEvents RadioButton1 As System.Windows.Forms.RadioButton
+    Friend WithEvents radMove As System.Windows.Forms.RadioButton
     Friend WithEvents lstConversions As System.Windows.Forms.ListBox
     Friend WithEvents btnConvert As System.Windows.Forms.Button
     Friend WithEvents lblStatus As System.Windows.Forms.Label

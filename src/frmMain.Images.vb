@@ -584,7 +584,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub RadioButton1_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles RadioButton1.CheckedChanged
+    Private Sub radMove_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs) Handles radMove.CheckedChanged
 
     End Sub
 

@@ -100,7 +100,7 @@ Public Class ImageTests
     <Fact>
     Public Sub MoveLeavesNoSourceFile()
         AddPages("100-0001.tif")
-        Assert.Equal("ConvertImages finished.", Convert("ConvertImages", "RadioButton1"))
+        Assert.Equal("ConvertImages finished.", Convert("ConvertImages", "radMove"))
         Assert.Equal("page 100-0001.tif", File.ReadAllText(Target("15", "100-0001.tif")))
         Assert.Empty(Directory.GetFiles(mSource))
     End Sub

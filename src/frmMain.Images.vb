@@ -276,7 +276,6 @@ Partial Public Class frmMain
             ' date, not the source date.
             dtDocDate = GetRecordDate(conDest, iDocID)
 
-            sDeptName = sDeptName
             ' The folder has the form Department\yyyy\MMM\dd, for example "Recording\2001\Mar\15";
             ' MMM follows the current culture.
             sTargetPath = sDeptName & "\" & Format(dtDocDate, "yyyy\\MMM\\dd")

@@ -295,7 +295,6 @@ Partial Public Class frmMain
             ' The folder date comes from the stored record date of the document.
             dtmFiled = GetRecordDate(conDest, lngDocID)
 
-            strDept = strDept
             ' In the format, "\\" yields a literal backslash. Example: department "Land" and 15
             ' Apr 2003 give "Land\2003\Apr\15". MMM follows the current culture's month names.
             strDeptFoldered = strDept & "\" & Format(dtmFiled, "yyyy\\MMM\\dd")

@@ -451,7 +451,7 @@ Partial Public Class frmMain
         Dim sTargetPath As String
         Dim sSQL As String
         Dim sDocNumber As String
-        Dim sSearchOption As String
+        Dim searchOption As IO.SearchOption
 
         Dim adSource As New Odbc.OdbcCommand
         Dim ad As New SqlClient.SqlCommand
@@ -500,13 +500,12 @@ Partial Public Class frmMain
         dirSource = New IO.DirectoryInfo(sImageFolder)
 
         If chkSearch.Checked Then
-            ' 1 and 0 map to SearchOption.AllDirectories and TopDirectoryOnly in the cast below.
-            sSearchOption = 1
+            searchOption = IO.SearchOption.AllDirectories
         Else
-            sSearchOption = 0
+            searchOption = IO.SearchOption.TopDirectoryOnly
         End If
 
-        For Each filSource As IO.FileInfo In dirSource.GetFiles("*.*", CType(CInt(sSearchOption), IO.SearchOption))
+        For Each filSource As IO.FileInfo In dirSource.GetFiles("*.*", searchOption)
             ' A page file is named <DocNumber>-<page, four digits>.tif and keeps its name in the
             ' document's folder, <department>\yyyy\MMM\dd of its record date.
             sRealFileName = filSource.Name

@@ -322,7 +322,7 @@ Partial Public Class frmMain
                 If Not IsDBNull(MyReader.Item("Management")) Then decMgmtFee = CDec(Val(MyReader.Item("Management") & ""))
                 Dim decTransfer As Decimal = 0.0
                 If Not IsDBNull(MyReader.Item("Transfer")) Then decTransfer = CDec(Val(MyReader.Item("Transfer") & ""))
-                decTotalFees = CDec(decFee + decRecFee + decStateFee + decTransfer + decMgmtFee)
+                decTotalFees = decFee + decRecFee + decStateFee + decTransfer + decMgmtFee
                 Dim iReceiptID As Integer = 0
                 Dim sReceiptNumber As String = String.Empty
                 'Only generate a receipt if a fee was present

@@ -180,12 +180,12 @@ Partial Public Class frmMain
                     sEndPage = sPage.Substring(sPage.LastIndexOf("-") + 1, sPage.Length - (sPage.LastIndexOf("-") + 1))
                 End If
 
-                If IsNumeric(sStartPage) Then iPage = Val(sStartPage & "")
-                If IsNumeric(sEndPage) Then iActualPageCount = Val(sEndPage & "") - iPage + 1
+                If IsNumeric(sStartPage) Then iPage = Val(sStartPage)
+                If IsNumeric(sEndPage) Then iActualPageCount = Val(sEndPage) - iPage + 1
             Else
                 ' A single-page record starts at Page and has one page.
                 sStartPage = sPage
-                If IsNumeric(sStartPage) Then iPage = Val(sStartPage & "") : iActualPageCount = 1
+                If IsNumeric(sStartPage) Then iPage = Val(sStartPage) : iActualPageCount = 1
             End If
 
             sPageNumber = sBook & " " & sPage

@@ -338,8 +338,8 @@ Partial Public Class frmMain
                 End If
 
                 ' Non-numeric ends leave the bound at 0.
-                If IsNumeric(strMinPage) Then intMinPage = CInt(Val(strMinPage & ""))
-                If IsNumeric(strMaxPage) Then intMaxPage = CInt(Val(strMaxPage & ""))
+                If IsNumeric(strMinPage) Then intMinPage = CInt(Val(strMinPage))
+                If IsNumeric(strMaxPage) Then intMaxPage = CInt(Val(strMaxPage))
 
             Else
 
@@ -348,7 +348,7 @@ Partial Public Class frmMain
                 strMinPage = strPage
                 If IsNumeric(strMinPage) Then
 
-                    intMinPage = CInt(Val(strMinPage & ""))
+                    intMinPage = CInt(Val(strMinPage))
 
                     intMaxPage = intMinPage
 

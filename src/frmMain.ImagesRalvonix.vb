@@ -95,7 +95,7 @@ Partial Public Class frmMain
                 pageNo = DbDataReaderSrc.Item("PageNo").ToString
                 ' The numeric page is stored with the image. The text form is zero-padded for the
                 ' file name, so 7 becomes "0007".
-                pageNumber = Val(String.Concat(pageNo, ""))
+                pageNumber = Val(pageNo)
                 pageNo = pageNo.PadLeft(4, "0")
             End If
 
@@ -132,7 +132,7 @@ Partial Public Class frmMain
             ' A documentID of 0 or less means no matching document was found in the destination
             ' for this department.
             If documentID > 0 Then
-                recordDate = CDate(GetRecordDate(conDest, documentID))
+                recordDate = GetRecordDate(conDest, documentID)
                 ' The escaped backslashes become literal folder separators, giving
                 ' department\year\abbreviated month\day.
                 departmentFolder = departmentName & "\" & Format(recordDate, "yyyy\\MMM\\dd")

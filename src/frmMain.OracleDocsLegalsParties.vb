@@ -240,7 +240,7 @@ Partial Public Class frmMain
 
                 If Not String.IsNullOrEmpty(fieldName) Then
                     If Not IsDBNull(dtr(fieldName)) Then
-                        docNumber = Trim(dtr(fieldName)) & String.Empty
+                        docNumber = Trim(dtr(fieldName))
 
 
                     End If

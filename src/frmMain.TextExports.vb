@@ -43,7 +43,7 @@ Partial Public Class frmMain
             strState = drSrc.Item("State") & ""
             ' Trim is given only non-null values, hence the DBNull check.
             If drSrc.Item("Zip") IsNot DBNull.Value Then
-                strZip = Trim(drSrc.Item("Zip")) & ""
+                strZip = Trim(drSrc.Item("Zip"))
             Else
                 strZip = ""
             End If
@@ -124,35 +124,34 @@ Partial Public Class frmMain
             ' Numeric document numbers pass through Val so leading zeros drop, e.g. "000123"
             ' becomes "123"; every converter applies the same step so GetDocID lookups agree.
             If IsNumeric(strDocNumber) Then
-                Dim lVal As Double = Val(strDocNumber & "")
-                strDocNumber = lVal.ToString()
+                strDocNumber = Val(strDocNumber).ToString()
             End If
             lDocID = GetDocID(conDest, strDocNumber)
             nGFlag = Val(drSrc.Item("GFlag") & "")
             nGRec = Val(drSrc.Item("GRec") & "")
             lPartyID = GetPartyID(conDest, lDocID, nGRec)
             If drSrc.Item("Addr1") IsNot DBNull.Value Then
-                strAddress1 = Trim(drSrc.Item("Addr1")) & ""
+                strAddress1 = Trim(drSrc.Item("Addr1"))
             Else
                 strAddress1 = ""
             End If
             If drSrc.Item("Addr2") IsNot DBNull.Value Then
-                strAddress2 = Trim(drSrc.Item("Addr2")) & ""
+                strAddress2 = Trim(drSrc.Item("Addr2"))
             Else
                 strAddress2 = ""
             End If
             If drSrc.Item("City") IsNot DBNull.Value Then
-                strCity = Trim(drSrc.Item("City")) & ""
+                strCity = Trim(drSrc.Item("City"))
             Else
                 strCity = ""
             End If
             If drSrc.Item("State") IsNot DBNull.Value Then
-                strState = Trim(drSrc.Item("State")) & ""
+                strState = Trim(drSrc.Item("State"))
             Else
                 strState = ""
             End If
             If drSrc.Item("Zip") IsNot DBNull.Value Then
-                strZip = Trim(drSrc.Item("Zip")) & ""
+                strZip = Trim(drSrc.Item("Zip"))
             Else
                 strZip = ""
             End If
@@ -224,20 +223,18 @@ Partial Public Class frmMain
         While drSrc.Read
             strDocNumber = Trim(drSrc.Item("DocNumber") & "")
             If IsNumeric(strDocNumber) Then
-                Dim lVal As Double = Val(strDocNumber & "")
-                strDocNumber = lVal.ToString()
+                strDocNumber = Val(strDocNumber).ToString()
             End If
             If drSrc.Item("RelatedDocNum") IsNot DBNull.Value Then
-                strRelatedDocNum = Trim(drSrc.Item("RelatedDocNum")) & ""
+                strRelatedDocNum = Trim(drSrc.Item("RelatedDocNum"))
                 If IsNumeric(strRelatedDocNum) Then
-                    Dim lVal As Double = Val(strRelatedDocNum & "")
-                    strRelatedDocNum = lVal.ToString()
+                    strRelatedDocNum = Val(strRelatedDocNum).ToString()
                 End If
             Else
                 strRelatedDocNum = ""
             End If
-            lDocID = GetDocID(conDest, strDocNumber) & ""
-            lRelatedDocID = GetDocID(conDest, strRelatedDocNum) & ""
+            lDocID = GetDocID(conDest, strDocNumber)
+            lRelatedDocID = GetDocID(conDest, strRelatedDocNum)
             ' When the related document exists, the link is held by ID and the text number is
             ' blanked; when it does not, the number is kept as text.
             If lRelatedDocID > 0 Then
@@ -292,8 +289,7 @@ Partial Public Class frmMain
         While drSrc.Read
             strDocNumber = Trim(drSrc.Item("DocNumber") & "")
             If IsNumeric(strDocNumber) Then
-                Dim lVal As Double = Val(strDocNumber & "")
-                strDocNumber = lVal.ToString()
+                strDocNumber = Val(strDocNumber).ToString()
             End If
             strParcel = drSrc.Item("Parcel") & ""
             lDocID = GetDocID(conDest, strDocNumber)
@@ -301,7 +297,7 @@ Partial Public Class frmMain
 
             ' Val reads only the leading number, so "12-345" is kept while blank, zero or
             ' letter-led parcels such as "A12" are skipped with no log entry.
-            If Val(strParcel & "") <> 0 Then
+            If Val(strParcel) <> 0 Then
                 If lDocID > 0 Then
                     strSql = "INSERT INTO AssessorNumbers (DocID, AssessorNumber, FromReceipt) " & _
                          "VALUES (" & lDocID & ", '" & SqlSafe(strParcel) & "', " & 0 & ")"
@@ -414,7 +410,7 @@ Partial Public Class frmMain
             End If
             File.WriteAllText(strSrcImages & "schema.ini", strDefFile)
 
-            strSql = "SELECT * FROM " & strTxtFile & ""
+            strSql = "SELECT * FROM " & strTxtFile
             cmdSrc.CommandText = strSql
 
             adpt.SelectCommand = cmdSrc

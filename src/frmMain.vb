@@ -62,12 +62,12 @@ Partial Public Class frmMain
         rsData = cmdSource.ExecuteReader
         Do While rsData.Read
             sCityName = rsData("MunicipalityDescription") & ""
-            sSubCode = rsData("SubdivisionCode").ToString & ""
+            sSubCode = rsData("SubdivisionCode").ToString
 
             sSubDescription = rsData("SubdivisionDescription") & ""
             ' Descriptions are cut to 70 characters, and the shortened text is what gets logged.
             If sSubDescription.Length > 70 Then
-                sSubDescription = sSubDescription.Substring(0, 70) & ""
+                sSubDescription = sSubDescription.Substring(0, 70)
                 WriteLogEntry("Truncating subdivision " & sSubDescription)
             End If
             cityID = GetCityID(conDest, sCityName)

@@ -26,7 +26,7 @@ Partial Public Class frmMain
         Dim cmdSrc As New OleDbCommand
         Dim cmdSrc2 As New OleDbCommand
         Dim cmdDest As New SqlCommand
-        Dim ds As New OleDbDataAdapter
+        Dim daSrc As New OleDbDataAdapter
         ' select data from source DB, as a dataset
         Dim MyReader As OleDbDataReader
         'establish db connection, source data (from access) extraction, set up data reader
@@ -36,7 +36,7 @@ Partial Public Class frmMain
         cmdDest.Connection = conDest
         'populate dataset from source
         mWarning = False
-        Dim iIdx As Integer, iRows As Integer
+        Dim iUserID As Integer, iRows As Integer
         If cboDepartments.Text = "" Then
             MessageBox.Show("Please select a department from the list.", "No Department Selected")
             mWarning = True
@@ -48,10 +48,10 @@ Partial Public Class frmMain
             'Get Data #1 - get all documents in Access DB
             Dim sSql As String = "SELECT * FROM none_INSTRUMENTS ORDER BY YearFiled, MmddFiled, FeeNum"
             cmdSrc.CommandText = sSql
-            ds.SelectCommand = cmdSrc
+            daSrc.SelectCommand = cmdSrc
             ' This fill runs the query once just to count rows into iRows. The reader below runs
             ' the same query again for the actual conversion.
-            ds.Fill(dt)
+            daSrc.Fill(dt)
             iRows = dt.Rows.Count
             'load database record into data reader
             MyReader = cmdSrc.ExecuteReader()
@@ -210,15 +210,15 @@ Partial Public Class frmMain
 
                 If Not String.IsNullOrEmpty(sAssignedToField) Then
                     If Not IsDBNull(MyReader.Item(sAssignedToField)) Then sAssignedToName = MyReader.Item(sAssignedToField) & String.Empty Else sAssignedToName = "docupro"
-                    iIdx = GetUserID(conDest, sAssignedToName)
+                    iUserID = GetUserID(conDest, sAssignedToName)
                 Else
                     sAssignedToName = "docupro"
-                    iIdx = 1
+                    iUserID = 1
                 End If
                 Dim UserIDField As New DirtyFieldData()
                 UserIDField.DataType = ConvertedDataType.Numeric
                 UserIDField.FieldName = "UserID"
-                UserIDField.SingleValue = CStr(iIdx)
+                UserIDField.SingleValue = CStr(iUserID)
                 dirtyFields.Add(UserIDField)
                 'Instrument fields
                 Dim sInsCodeField As String = "Code"
@@ -257,7 +257,7 @@ Partial Public Class frmMain
                     If Not IsDBNull(MyReader.Item(sNtCountField)) Then iNoteCount = Val(MyReader.Item(sNtCountField) & "")
                 End If
                 'Code to read multiline memo here using additional SQL connection
-                Dim sInstNotesRaw As New DataTable
+                Dim dtInstNotes As New DataTable
                 sSql = "SELECT Note FROM none_INST_NOTES WHERE FeeNum = ?"
                 cmdSrc2.CommandText = sSql
                 ' cmdSrc2 is reused for every row, so old parameters must be cleared or they
@@ -266,17 +266,17 @@ Partial Public Class frmMain
                 cmdSrc2.Parameters.AddWithValue("?", MyReader.Item(sDocNumField))
                 ' The same adapter is pointed at the notes command. The main loop reads through
                 ' MyReader, not the adapter, so the loop is unaffected.
-                ds.SelectCommand = cmdSrc2
-                ds.Fill(sInstNotesRaw)
-                Dim sNoteLine As DataRow
+                daSrc.SelectCommand = cmdSrc2
+                daSrc.Fill(dtInstNotes)
+                Dim drNoteLine As DataRow
                 ' Note rows are joined with line breaks and no leading break. With no rows, Notes
                 ' stays empty.
-                For Each sNoteLine In sInstNotesRaw.Rows
+                For Each drNoteLine In dtInstNotes.Rows
                     If Not String.IsNullOrEmpty(sNotes) Then
                         sNotes &= Environment.NewLine
-                        sNotes &= sNoteLine.Item("Note")
+                        sNotes &= drNoteLine.Item("Note")
                     Else
-                        sNotes = CStr(sNoteLine.Item("Note"))
+                        sNotes = CStr(drNoteLine.Item("Note"))
                     End If
                 Next
                 Dim NotesField As New DirtyFieldData()

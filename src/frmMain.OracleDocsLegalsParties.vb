@@ -36,16 +36,16 @@ Partial Public Class frmMain
 
         'Declare general-purpose variables.
 
-        Dim dtmModifiedDate As DateTime
-        Dim intModifiedUserID As Integer
-        Dim strModifiedUser As String
+        Dim dtmCreatedDate As DateTime
+        Dim intCreatedUserID As Integer
+        Dim strCreatedUser As String
         Dim strInstrument As String = String.Empty	'Instrument type
         Dim intGrantor As Integer	'Grantor index
         Dim strDocumentID As String
         Dim strLegal As String	'Legal description
         Dim strRowMessage As String	'Processing message for the row currently being processed.
         Dim intDocType As Integer	'Document type identifier for the Laserfiche interface
-        Dim dtmCreatedDate As DateTime
+        Dim dtmModifiedDate As DateTime
         Dim intTransferUserID As Integer
         Dim strTransferUser As String
         Dim strTransferDate, strTitle As String
@@ -123,14 +123,14 @@ Partial Public Class frmMain
             strDocumentID = rs("DOCUMENTID") & String.Empty
             strTransferUser = rs("MODIFIEDBY") & String.Empty
             intTransferUserID = GetUserID(conDest, strTransferUser)
-            strModifiedUser = rs("CREATEDBY") & String.Empty
-            intModifiedUserID = GetUserID(conDest, strModifiedUser)
+            strCreatedUser = rs("CREATEDBY") & String.Empty
+            intCreatedUserID = GetUserID(conDest, strCreatedUser)
 
             ' Rebuilds the timestamp by joining the date part and the time part of the source
             ' value as text and parsing it back, so the result follows the current culture's date
             ' format.
-            dtmModifiedDate = CDate(DateValue(rs("CREATEDATE")) & " " & TimeValue(rs("CREATEDATE")))
-            dtmCreatedDate = CDate(DateValue(rs("MODIFICATIONDATE")) & " " & TimeValue(rs("MODIFICATIONDATE")))
+            dtmCreatedDate = CDate(DateValue(rs("CREATEDATE")) & " " & TimeValue(rs("CREATEDATE")))
+            dtmModifiedDate = CDate(DateValue(rs("MODIFICATIONDATE")) & " " & TimeValue(rs("MODIFICATIONDATE")))
 
             strDocumentDataTable = String.Empty
 
@@ -362,7 +362,7 @@ Partial Public Class frmMain
         Dim retItem As DirtyFieldData
         Dim partyRecord As Domain.Party
         Dim prevDocNo As String
-        Dim prevDocId As String
+        Dim prevGranteeDocNo As String
 
         Dim grantors As New List(Of Domain.Party)
         Dim grantees As New List(Of Domain.Party)
@@ -537,10 +537,10 @@ Partial Public Class frmMain
                 retItem.SingleValue = prtyName
                 dirtyFields.Add(retItem)
 
-                ' prevDocId is a separate tracker that starts as Nothing. For any non-empty
-                ' FeeNum, grantee numbering therefore restarts at 1 rather than continuing from
-                ' the last grantor document.
-                If prevDocId <> docNumber Then
+                ' prevGranteeDocNo is a separate tracker that starts as Nothing. For any
+                ' non-empty FeeNum, grantee numbering therefore restarts at 1 rather than
+                ' continuing from the last grantor document.
+                If prevGranteeDocNo <> docNumber Then
                     count = 0
                 End If
 
@@ -580,7 +580,7 @@ Partial Public Class frmMain
                     WriteLogEntry(" no document found for grantee " & partyRecord.PartyName)
                 End If
 
-                prevDocId = docNumber
+                prevGranteeDocNo = docNumber
 
             Loop
 

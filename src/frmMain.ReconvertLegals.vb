@@ -57,10 +57,10 @@ Partial Public Class frmMain
         Dim strNameCounter As String
         Dim strNameTypeCounter As String
         Dim strCriteria As String
-        Dim lglDocID0, lglDocID1, lglDocID2, lglDocID3, lglDocID4, lglDocID5, _
-            lglDocID6, lglDocID7, lglDocID8, lglDocID9, lglDocID10, _
-            lglDocID11, lglDocID12, lglDocID13, lglDocID14 As Legal
-        Dim mLegals As List(Of Legal)
+        Dim legal0, legal1, legal2, legal3, legal4, legal5, _
+            legal6, legal7, legal8, legal9, legal10, _
+            legal11, legal12, legal13, legal14 As Legal
+        Dim lstLegals As List(Of Legal)
         Dim strYearFiled As String
         Dim strMmddFiled As String
         Dim strFeeNum As String
@@ -656,7 +656,7 @@ Partial Public Class frmMain
                 UpdateStatus("Converting legals for doc " & strFullFileNumber, False)
 
                 'Cleanup
-                mLegals = New List(Of Legal)
+                lstLegals = New List(Of Legal)
 
                 'Legals
                 If String.IsNullOrEmpty(strLegals0) = False Then
@@ -666,31 +666,31 @@ Partial Public Class frmMain
                     ' continuation leaves the legal text unchanged.
                     strLegals0 = strLegals0 & strNames0
 
-                    lglDocID0 = New Legal
-                    lglDocID0.DocID = intDocumentID
-                    lglDocID0.Notes = strLegals0
+                    legal0 = New Legal
+                    legal0.DocID = intDocumentID
+                    legal0.Notes = strLegals0
                     ' LegalSort is the slot number plus one, giving a range of 1 to 15. Slots fill
                     ' without gaps, so a row's stored legals are numbered 1, 2, 3 and so on, in
                     ' the order their type 5 or 9 values appeared in the name columns.
-                    lglDocID0.LegalSort = 1
+                    legal0.LegalSort = 1
                     ' Only Notes carries converted text. Every structured field is set to an empty
                     ' string or zero for each legal this method builds.
-                    lglDocID0.Legal = String.Empty
-                    lglDocID0.Block = String.Empty
-                    lglDocID0.Lot = String.Empty
-                    lglDocID0.CityID = 0
-                    lglDocID0.SubdivisionID = 0
-                    lglDocID0.LegalCompare = 0
-                    lglDocID0.Page = 0
-                    lglDocID0.SurveyName = String.Empty
-                    lglDocID0.AbstractNumber = 0
-                    lglDocID0.Twp = String.Empty
-                    lglDocID0.Rge = String.Empty
-                    lglDocID0.Sec = String.Empty
-                    lglDocID0.Custom1 = String.Empty
-                    lglDocID0.Custom2 = String.Empty
-                    lglDocID0.Custom3 = String.Empty
-                    mLegals.Add(lglDocID0)
+                    legal0.Legal = String.Empty
+                    legal0.Block = String.Empty
+                    legal0.Lot = String.Empty
+                    legal0.CityID = 0
+                    legal0.SubdivisionID = 0
+                    legal0.LegalCompare = 0
+                    legal0.Page = 0
+                    legal0.SurveyName = String.Empty
+                    legal0.AbstractNumber = 0
+                    legal0.Twp = String.Empty
+                    legal0.Rge = String.Empty
+                    legal0.Sec = String.Empty
+                    legal0.Custom1 = String.Empty
+                    legal0.Custom2 = String.Empty
+                    legal0.Custom3 = String.Empty
+                    lstLegals.Add(legal0)
 
                 End If
 
@@ -698,26 +698,26 @@ Partial Public Class frmMain
 
                     strLegals1 = strLegals1 & strNames1
 
-                    lglDocID1 = New Legal
-                    lglDocID1.DocID = intDocumentID
-                    lglDocID1.Notes = strLegals1
-                    lglDocID1.LegalSort = 2
-                    lglDocID1.Legal = String.Empty
-                    lglDocID1.Block = String.Empty
-                    lglDocID1.Lot = String.Empty
-                    lglDocID1.CityID = 0
-                    lglDocID1.SubdivisionID = 0
-                    lglDocID1.LegalCompare = 0
-                    lglDocID1.Page = 0
-                    lglDocID1.SurveyName = String.Empty
-                    lglDocID1.AbstractNumber = 0
-                    lglDocID1.Twp = String.Empty
-                    lglDocID1.Rge = String.Empty
-                    lglDocID1.Sec = String.Empty
-                    lglDocID1.Custom1 = String.Empty
-                    lglDocID1.Custom2 = String.Empty
-                    lglDocID1.Custom3 = String.Empty
-                    mLegals.Add(lglDocID1)
+                    legal1 = New Legal
+                    legal1.DocID = intDocumentID
+                    legal1.Notes = strLegals1
+                    legal1.LegalSort = 2
+                    legal1.Legal = String.Empty
+                    legal1.Block = String.Empty
+                    legal1.Lot = String.Empty
+                    legal1.CityID = 0
+                    legal1.SubdivisionID = 0
+                    legal1.LegalCompare = 0
+                    legal1.Page = 0
+                    legal1.SurveyName = String.Empty
+                    legal1.AbstractNumber = 0
+                    legal1.Twp = String.Empty
+                    legal1.Rge = String.Empty
+                    legal1.Sec = String.Empty
+                    legal1.Custom1 = String.Empty
+                    legal1.Custom2 = String.Empty
+                    legal1.Custom3 = String.Empty
+                    lstLegals.Add(legal1)
 
                 End If
 
@@ -725,26 +725,26 @@ Partial Public Class frmMain
 
                     strLegals2 = strLegals2 & strNames2
 
-                    lglDocID2 = New Legal
-                    lglDocID2.DocID = intDocumentID
-                    lglDocID2.Notes = strLegals2
-                    lglDocID2.LegalSort = 3
-                    lglDocID2.Legal = String.Empty
-                    lglDocID2.Block = String.Empty
-                    lglDocID2.Lot = String.Empty
-                    lglDocID2.CityID = 0
-                    lglDocID2.SubdivisionID = 0
-                    lglDocID2.LegalCompare = 0
-                    lglDocID2.Page = 0
-                    lglDocID2.SurveyName = String.Empty
-                    lglDocID2.AbstractNumber = 0
-                    lglDocID2.Twp = String.Empty
-                    lglDocID2.Rge = String.Empty
-                    lglDocID2.Sec = String.Empty
-                    lglDocID2.Custom1 = String.Empty
-                    lglDocID2.Custom2 = String.Empty
-                    lglDocID2.Custom3 = String.Empty
-                    mLegals.Add(lglDocID2)
+                    legal2 = New Legal
+                    legal2.DocID = intDocumentID
+                    legal2.Notes = strLegals2
+                    legal2.LegalSort = 3
+                    legal2.Legal = String.Empty
+                    legal2.Block = String.Empty
+                    legal2.Lot = String.Empty
+                    legal2.CityID = 0
+                    legal2.SubdivisionID = 0
+                    legal2.LegalCompare = 0
+                    legal2.Page = 0
+                    legal2.SurveyName = String.Empty
+                    legal2.AbstractNumber = 0
+                    legal2.Twp = String.Empty
+                    legal2.Rge = String.Empty
+                    legal2.Sec = String.Empty
+                    legal2.Custom1 = String.Empty
+                    legal2.Custom2 = String.Empty
+                    legal2.Custom3 = String.Empty
+                    lstLegals.Add(legal2)
 
                 End If
 
@@ -752,26 +752,26 @@ Partial Public Class frmMain
 
                     strLegals3 = strLegals3 & strNames3
 
-                    lglDocID3 = New Legal
-                    lglDocID3.DocID = intDocumentID
-                    lglDocID3.Notes = strLegals3
-                    lglDocID3.LegalSort = 4
-                    lglDocID3.Legal = String.Empty
-                    lglDocID3.Block = String.Empty
-                    lglDocID3.Lot = String.Empty
-                    lglDocID3.CityID = 0
-                    lglDocID3.SubdivisionID = 0
-                    lglDocID3.LegalCompare = 0
-                    lglDocID3.Page = 0
-                    lglDocID3.SurveyName = String.Empty
-                    lglDocID3.AbstractNumber = 0
-                    lglDocID3.Twp = String.Empty
-                    lglDocID3.Rge = String.Empty
-                    lglDocID3.Sec = String.Empty
-                    lglDocID3.Custom1 = String.Empty
-                    lglDocID3.Custom2 = String.Empty
-                    lglDocID3.Custom3 = String.Empty
-                    mLegals.Add(lglDocID3)
+                    legal3 = New Legal
+                    legal3.DocID = intDocumentID
+                    legal3.Notes = strLegals3
+                    legal3.LegalSort = 4
+                    legal3.Legal = String.Empty
+                    legal3.Block = String.Empty
+                    legal3.Lot = String.Empty
+                    legal3.CityID = 0
+                    legal3.SubdivisionID = 0
+                    legal3.LegalCompare = 0
+                    legal3.Page = 0
+                    legal3.SurveyName = String.Empty
+                    legal3.AbstractNumber = 0
+                    legal3.Twp = String.Empty
+                    legal3.Rge = String.Empty
+                    legal3.Sec = String.Empty
+                    legal3.Custom1 = String.Empty
+                    legal3.Custom2 = String.Empty
+                    legal3.Custom3 = String.Empty
+                    lstLegals.Add(legal3)
 
                 End If
 
@@ -779,26 +779,26 @@ Partial Public Class frmMain
 
                     strLegals4 = strLegals4 & strNames4
 
-                    lglDocID4 = New Legal
-                    lglDocID4.DocID = intDocumentID
-                    lglDocID4.Notes = strLegals4
-                    lglDocID4.LegalSort = 5
-                    lglDocID4.Legal = String.Empty
-                    lglDocID4.Block = String.Empty
-                    lglDocID4.Lot = String.Empty
-                    lglDocID4.CityID = 0
-                    lglDocID4.SubdivisionID = 0
-                    lglDocID4.LegalCompare = 0
-                    lglDocID4.Page = 0
-                    lglDocID4.SurveyName = String.Empty
-                    lglDocID4.AbstractNumber = 0
-                    lglDocID4.Twp = String.Empty
-                    lglDocID4.Rge = String.Empty
-                    lglDocID4.Sec = String.Empty
-                    lglDocID4.Custom1 = String.Empty
-                    lglDocID4.Custom2 = String.Empty
-                    lglDocID4.Custom3 = String.Empty
-                    mLegals.Add(lglDocID4)
+                    legal4 = New Legal
+                    legal4.DocID = intDocumentID
+                    legal4.Notes = strLegals4
+                    legal4.LegalSort = 5
+                    legal4.Legal = String.Empty
+                    legal4.Block = String.Empty
+                    legal4.Lot = String.Empty
+                    legal4.CityID = 0
+                    legal4.SubdivisionID = 0
+                    legal4.LegalCompare = 0
+                    legal4.Page = 0
+                    legal4.SurveyName = String.Empty
+                    legal4.AbstractNumber = 0
+                    legal4.Twp = String.Empty
+                    legal4.Rge = String.Empty
+                    legal4.Sec = String.Empty
+                    legal4.Custom1 = String.Empty
+                    legal4.Custom2 = String.Empty
+                    legal4.Custom3 = String.Empty
+                    lstLegals.Add(legal4)
 
                 End If
 
@@ -806,26 +806,26 @@ Partial Public Class frmMain
 
                     strLegals5 = strLegals5 & strNames5
 
-                    lglDocID5 = New Legal
-                    lglDocID5.DocID = intDocumentID
-                    lglDocID5.Notes = strLegals5
-                    lglDocID5.LegalSort = 6
-                    lglDocID5.Legal = String.Empty
-                    lglDocID5.Block = String.Empty
-                    lglDocID5.Lot = String.Empty
-                    lglDocID5.CityID = 0
-                    lglDocID5.SubdivisionID = 0
-                    lglDocID5.LegalCompare = 0
-                    lglDocID5.Page = 0
-                    lglDocID5.SurveyName = String.Empty
-                    lglDocID5.AbstractNumber = 0
-                    lglDocID5.Twp = String.Empty
-                    lglDocID5.Rge = String.Empty
-                    lglDocID5.Sec = String.Empty
-                    lglDocID5.Custom1 = String.Empty
-                    lglDocID5.Custom2 = String.Empty
-                    lglDocID5.Custom3 = String.Empty
-                    mLegals.Add(lglDocID5)
+                    legal5 = New Legal
+                    legal5.DocID = intDocumentID
+                    legal5.Notes = strLegals5
+                    legal5.LegalSort = 6
+                    legal5.Legal = String.Empty
+                    legal5.Block = String.Empty
+                    legal5.Lot = String.Empty
+                    legal5.CityID = 0
+                    legal5.SubdivisionID = 0
+                    legal5.LegalCompare = 0
+                    legal5.Page = 0
+                    legal5.SurveyName = String.Empty
+                    legal5.AbstractNumber = 0
+                    legal5.Twp = String.Empty
+                    legal5.Rge = String.Empty
+                    legal5.Sec = String.Empty
+                    legal5.Custom1 = String.Empty
+                    legal5.Custom2 = String.Empty
+                    legal5.Custom3 = String.Empty
+                    lstLegals.Add(legal5)
 
                 End If
 
@@ -833,26 +833,26 @@ Partial Public Class frmMain
 
                     strLegals6 = strLegals6 & strNames6
 
-                    lglDocID6 = New Legal
-                    lglDocID6.DocID = intDocumentID
-                    lglDocID6.Notes = strLegals6
-                    lglDocID6.LegalSort = 7
-                    lglDocID6.Legal = String.Empty
-                    lglDocID6.Block = String.Empty
-                    lglDocID6.Lot = String.Empty
-                    lglDocID6.CityID = 0
-                    lglDocID6.SubdivisionID = 0
-                    lglDocID6.LegalCompare = 0
-                    lglDocID6.Page = 0
-                    lglDocID6.SurveyName = String.Empty
-                    lglDocID6.AbstractNumber = 0
-                    lglDocID6.Twp = String.Empty
-                    lglDocID6.Rge = String.Empty
-                    lglDocID6.Sec = String.Empty
-                    lglDocID6.Custom1 = String.Empty
-                    lglDocID6.Custom2 = String.Empty
-                    lglDocID6.Custom3 = String.Empty
-                    mLegals.Add(lglDocID6)
+                    legal6 = New Legal
+                    legal6.DocID = intDocumentID
+                    legal6.Notes = strLegals6
+                    legal6.LegalSort = 7
+                    legal6.Legal = String.Empty
+                    legal6.Block = String.Empty
+                    legal6.Lot = String.Empty
+                    legal6.CityID = 0
+                    legal6.SubdivisionID = 0
+                    legal6.LegalCompare = 0
+                    legal6.Page = 0
+                    legal6.SurveyName = String.Empty
+                    legal6.AbstractNumber = 0
+                    legal6.Twp = String.Empty
+                    legal6.Rge = String.Empty
+                    legal6.Sec = String.Empty
+                    legal6.Custom1 = String.Empty
+                    legal6.Custom2 = String.Empty
+                    legal6.Custom3 = String.Empty
+                    lstLegals.Add(legal6)
 
                 End If
 
@@ -860,26 +860,26 @@ Partial Public Class frmMain
 
                     strLegals7 = strLegals7 & strNames7
 
-                    lglDocID7 = New Legal
-                    lglDocID7.DocID = intDocumentID
-                    lglDocID7.Notes = strLegals7
-                    lglDocID7.LegalSort = 8
-                    lglDocID7.Legal = String.Empty
-                    lglDocID7.Block = String.Empty
-                    lglDocID7.Lot = String.Empty
-                    lglDocID7.CityID = 0
-                    lglDocID7.SubdivisionID = 0
-                    lglDocID7.LegalCompare = 0
-                    lglDocID7.Page = 0
-                    lglDocID7.SurveyName = String.Empty
-                    lglDocID7.AbstractNumber = 0
-                    lglDocID7.Twp = String.Empty
-                    lglDocID7.Rge = String.Empty
-                    lglDocID7.Sec = String.Empty
-                    lglDocID7.Custom1 = String.Empty
-                    lglDocID7.Custom2 = String.Empty
-                    lglDocID7.Custom3 = String.Empty
-                    mLegals.Add(lglDocID7)
+                    legal7 = New Legal
+                    legal7.DocID = intDocumentID
+                    legal7.Notes = strLegals7
+                    legal7.LegalSort = 8
+                    legal7.Legal = String.Empty
+                    legal7.Block = String.Empty
+                    legal7.Lot = String.Empty
+                    legal7.CityID = 0
+                    legal7.SubdivisionID = 0
+                    legal7.LegalCompare = 0
+                    legal7.Page = 0
+                    legal7.SurveyName = String.Empty
+                    legal7.AbstractNumber = 0
+                    legal7.Twp = String.Empty
+                    legal7.Rge = String.Empty
+                    legal7.Sec = String.Empty
+                    legal7.Custom1 = String.Empty
+                    legal7.Custom2 = String.Empty
+                    legal7.Custom3 = String.Empty
+                    lstLegals.Add(legal7)
 
                 End If
 
@@ -887,26 +887,26 @@ Partial Public Class frmMain
 
                     strLegals8 = strLegals8 & strNames8
 
-                    lglDocID8 = New Legal
-                    lglDocID8.DocID = intDocumentID
-                    lglDocID8.Notes = strLegals8
-                    lglDocID8.LegalSort = 9
-                    lglDocID8.Legal = String.Empty
-                    lglDocID8.Block = String.Empty
-                    lglDocID8.Lot = String.Empty
-                    lglDocID8.CityID = 0
-                    lglDocID8.SubdivisionID = 0
-                    lglDocID8.LegalCompare = 0
-                    lglDocID8.Page = 0
-                    lglDocID8.SurveyName = String.Empty
-                    lglDocID8.AbstractNumber = 0
-                    lglDocID8.Twp = String.Empty
-                    lglDocID8.Rge = String.Empty
-                    lglDocID8.Sec = String.Empty
-                    lglDocID8.Custom1 = String.Empty
-                    lglDocID8.Custom2 = String.Empty
-                    lglDocID8.Custom3 = String.Empty
-                    mLegals.Add(lglDocID8)
+                    legal8 = New Legal
+                    legal8.DocID = intDocumentID
+                    legal8.Notes = strLegals8
+                    legal8.LegalSort = 9
+                    legal8.Legal = String.Empty
+                    legal8.Block = String.Empty
+                    legal8.Lot = String.Empty
+                    legal8.CityID = 0
+                    legal8.SubdivisionID = 0
+                    legal8.LegalCompare = 0
+                    legal8.Page = 0
+                    legal8.SurveyName = String.Empty
+                    legal8.AbstractNumber = 0
+                    legal8.Twp = String.Empty
+                    legal8.Rge = String.Empty
+                    legal8.Sec = String.Empty
+                    legal8.Custom1 = String.Empty
+                    legal8.Custom2 = String.Empty
+                    legal8.Custom3 = String.Empty
+                    lstLegals.Add(legal8)
 
                 End If
 
@@ -914,26 +914,26 @@ Partial Public Class frmMain
 
                     strLegals9 = strLegals9 & strNames9
 
-                    lglDocID9 = New Legal
-                    lglDocID9.DocID = intDocumentID
-                    lglDocID9.Notes = strLegals9
-                    lglDocID9.LegalSort = 10
-                    lglDocID9.Legal = String.Empty
-                    lglDocID9.Block = String.Empty
-                    lglDocID9.Lot = String.Empty
-                    lglDocID9.CityID = 0
-                    lglDocID9.SubdivisionID = 0
-                    lglDocID9.LegalCompare = 0
-                    lglDocID9.Page = 0
-                    lglDocID9.SurveyName = String.Empty
-                    lglDocID9.AbstractNumber = 0
-                    lglDocID9.Twp = String.Empty
-                    lglDocID9.Rge = String.Empty
-                    lglDocID9.Sec = String.Empty
-                    lglDocID9.Custom1 = String.Empty
-                    lglDocID9.Custom2 = String.Empty
-                    lglDocID9.Custom3 = String.Empty
-                    mLegals.Add(lglDocID9)
+                    legal9 = New Legal
+                    legal9.DocID = intDocumentID
+                    legal9.Notes = strLegals9
+                    legal9.LegalSort = 10
+                    legal9.Legal = String.Empty
+                    legal9.Block = String.Empty
+                    legal9.Lot = String.Empty
+                    legal9.CityID = 0
+                    legal9.SubdivisionID = 0
+                    legal9.LegalCompare = 0
+                    legal9.Page = 0
+                    legal9.SurveyName = String.Empty
+                    legal9.AbstractNumber = 0
+                    legal9.Twp = String.Empty
+                    legal9.Rge = String.Empty
+                    legal9.Sec = String.Empty
+                    legal9.Custom1 = String.Empty
+                    legal9.Custom2 = String.Empty
+                    legal9.Custom3 = String.Empty
+                    lstLegals.Add(legal9)
 
                 End If
 
@@ -941,26 +941,26 @@ Partial Public Class frmMain
 
                     strLegals10 = strLegals10 & strNames10
 
-                    lglDocID10 = New Legal
-                    lglDocID10.DocID = intDocumentID
-                    lglDocID10.Notes = strLegals10
-                    lglDocID10.LegalSort = 11
-                    lglDocID10.Legal = String.Empty
-                    lglDocID10.Block = String.Empty
-                    lglDocID10.Lot = String.Empty
-                    lglDocID10.CityID = 0
-                    lglDocID10.SubdivisionID = 0
-                    lglDocID10.LegalCompare = 0
-                    lglDocID10.Page = 0
-                    lglDocID10.SurveyName = String.Empty
-                    lglDocID10.AbstractNumber = 0
-                    lglDocID10.Twp = String.Empty
-                    lglDocID10.Rge = String.Empty
-                    lglDocID10.Sec = String.Empty
-                    lglDocID10.Custom1 = String.Empty
-                    lglDocID10.Custom2 = String.Empty
-                    lglDocID10.Custom3 = String.Empty
-                    mLegals.Add(lglDocID10)
+                    legal10 = New Legal
+                    legal10.DocID = intDocumentID
+                    legal10.Notes = strLegals10
+                    legal10.LegalSort = 11
+                    legal10.Legal = String.Empty
+                    legal10.Block = String.Empty
+                    legal10.Lot = String.Empty
+                    legal10.CityID = 0
+                    legal10.SubdivisionID = 0
+                    legal10.LegalCompare = 0
+                    legal10.Page = 0
+                    legal10.SurveyName = String.Empty
+                    legal10.AbstractNumber = 0
+                    legal10.Twp = String.Empty
+                    legal10.Rge = String.Empty
+                    legal10.Sec = String.Empty
+                    legal10.Custom1 = String.Empty
+                    legal10.Custom2 = String.Empty
+                    legal10.Custom3 = String.Empty
+                    lstLegals.Add(legal10)
 
                 End If
 
@@ -968,26 +968,26 @@ Partial Public Class frmMain
 
                     strLegals11 = strLegals11 & strNames11
 
-                    lglDocID11 = New Legal
-                    lglDocID11.DocID = intDocumentID
-                    lglDocID11.Notes = strLegals11
-                    lglDocID11.LegalSort = 12
-                    lglDocID11.Legal = String.Empty
-                    lglDocID11.Block = String.Empty
-                    lglDocID11.Lot = String.Empty
-                    lglDocID11.CityID = 0
-                    lglDocID11.SubdivisionID = 0
-                    lglDocID11.LegalCompare = 0
-                    lglDocID11.Page = 0
-                    lglDocID11.SurveyName = String.Empty
-                    lglDocID11.AbstractNumber = 0
-                    lglDocID11.Twp = String.Empty
-                    lglDocID11.Rge = String.Empty
-                    lglDocID11.Sec = String.Empty
-                    lglDocID11.Custom1 = String.Empty
-                    lglDocID11.Custom2 = String.Empty
-                    lglDocID11.Custom3 = String.Empty
-                    mLegals.Add(lglDocID11)
+                    legal11 = New Legal
+                    legal11.DocID = intDocumentID
+                    legal11.Notes = strLegals11
+                    legal11.LegalSort = 12
+                    legal11.Legal = String.Empty
+                    legal11.Block = String.Empty
+                    legal11.Lot = String.Empty
+                    legal11.CityID = 0
+                    legal11.SubdivisionID = 0
+                    legal11.LegalCompare = 0
+                    legal11.Page = 0
+                    legal11.SurveyName = String.Empty
+                    legal11.AbstractNumber = 0
+                    legal11.Twp = String.Empty
+                    legal11.Rge = String.Empty
+                    legal11.Sec = String.Empty
+                    legal11.Custom1 = String.Empty
+                    legal11.Custom2 = String.Empty
+                    legal11.Custom3 = String.Empty
+                    lstLegals.Add(legal11)
 
                 End If
 
@@ -995,26 +995,26 @@ Partial Public Class frmMain
 
                     strLegals12 = strLegals12 & strNames12
 
-                    lglDocID12 = New Legal
-                    lglDocID12.DocID = intDocumentID
-                    lglDocID12.Notes = strLegals12
-                    lglDocID12.LegalSort = 13
-                    lglDocID12.Legal = String.Empty
-                    lglDocID12.Block = String.Empty
-                    lglDocID12.Lot = String.Empty
-                    lglDocID12.CityID = 0
-                    lglDocID12.SubdivisionID = 0
-                    lglDocID12.LegalCompare = 0
-                    lglDocID12.Page = 0
-                    lglDocID12.SurveyName = String.Empty
-                    lglDocID12.AbstractNumber = 0
-                    lglDocID12.Twp = String.Empty
-                    lglDocID12.Rge = String.Empty
-                    lglDocID12.Sec = String.Empty
-                    lglDocID12.Custom1 = String.Empty
-                    lglDocID12.Custom2 = String.Empty
-                    lglDocID12.Custom3 = String.Empty
-                    mLegals.Add(lglDocID12)
+                    legal12 = New Legal
+                    legal12.DocID = intDocumentID
+                    legal12.Notes = strLegals12
+                    legal12.LegalSort = 13
+                    legal12.Legal = String.Empty
+                    legal12.Block = String.Empty
+                    legal12.Lot = String.Empty
+                    legal12.CityID = 0
+                    legal12.SubdivisionID = 0
+                    legal12.LegalCompare = 0
+                    legal12.Page = 0
+                    legal12.SurveyName = String.Empty
+                    legal12.AbstractNumber = 0
+                    legal12.Twp = String.Empty
+                    legal12.Rge = String.Empty
+                    legal12.Sec = String.Empty
+                    legal12.Custom1 = String.Empty
+                    legal12.Custom2 = String.Empty
+                    legal12.Custom3 = String.Empty
+                    lstLegals.Add(legal12)
 
                 End If
 
@@ -1022,26 +1022,26 @@ Partial Public Class frmMain
 
                     strLegals13 = strLegals13 & strNames13
 
-                    lglDocID13 = New Legal
-                    lglDocID13.DocID = intDocumentID
-                    lglDocID13.Notes = strLegals13
-                    lglDocID13.LegalSort = 14
-                    lglDocID13.Legal = String.Empty
-                    lglDocID13.Block = String.Empty
-                    lglDocID13.Lot = String.Empty
-                    lglDocID13.CityID = 0
-                    lglDocID13.SubdivisionID = 0
-                    lglDocID13.LegalCompare = 0
-                    lglDocID13.Page = 0
-                    lglDocID13.SurveyName = String.Empty
-                    lglDocID13.AbstractNumber = 0
-                    lglDocID13.Twp = String.Empty
-                    lglDocID13.Rge = String.Empty
-                    lglDocID13.Sec = String.Empty
-                    lglDocID13.Custom1 = String.Empty
-                    lglDocID13.Custom2 = String.Empty
-                    lglDocID13.Custom3 = String.Empty
-                    mLegals.Add(lglDocID13)
+                    legal13 = New Legal
+                    legal13.DocID = intDocumentID
+                    legal13.Notes = strLegals13
+                    legal13.LegalSort = 14
+                    legal13.Legal = String.Empty
+                    legal13.Block = String.Empty
+                    legal13.Lot = String.Empty
+                    legal13.CityID = 0
+                    legal13.SubdivisionID = 0
+                    legal13.LegalCompare = 0
+                    legal13.Page = 0
+                    legal13.SurveyName = String.Empty
+                    legal13.AbstractNumber = 0
+                    legal13.Twp = String.Empty
+                    legal13.Rge = String.Empty
+                    legal13.Sec = String.Empty
+                    legal13.Custom1 = String.Empty
+                    legal13.Custom2 = String.Empty
+                    legal13.Custom3 = String.Empty
+                    lstLegals.Add(legal13)
 
                 End If
 
@@ -1049,32 +1049,32 @@ Partial Public Class frmMain
 
                     strLegals14 = strLegals14 & strNames14
 
-                    lglDocID14 = New Legal
-                    lglDocID14.DocID = intDocumentID
-                    lglDocID14.Notes = strLegals14
-                    lglDocID14.LegalSort = 15
-                    lglDocID14.Legal = String.Empty
-                    lglDocID14.Block = String.Empty
-                    lglDocID14.Lot = String.Empty
-                    lglDocID14.CityID = 0
-                    lglDocID14.SubdivisionID = 0
-                    lglDocID14.LegalCompare = 0
-                    lglDocID14.Page = 0
-                    lglDocID14.SurveyName = String.Empty
-                    lglDocID14.AbstractNumber = 0
-                    lglDocID14.Twp = String.Empty
-                    lglDocID14.Rge = String.Empty
-                    lglDocID14.Sec = String.Empty
-                    lglDocID14.Custom1 = String.Empty
-                    lglDocID14.Custom2 = String.Empty
-                    lglDocID14.Custom3 = String.Empty
-                    mLegals.Add(lglDocID14)
+                    legal14 = New Legal
+                    legal14.DocID = intDocumentID
+                    legal14.Notes = strLegals14
+                    legal14.LegalSort = 15
+                    legal14.Legal = String.Empty
+                    legal14.Block = String.Empty
+                    legal14.Lot = String.Empty
+                    legal14.CityID = 0
+                    legal14.SubdivisionID = 0
+                    legal14.LegalCompare = 0
+                    legal14.Page = 0
+                    legal14.SurveyName = String.Empty
+                    legal14.AbstractNumber = 0
+                    legal14.Twp = String.Empty
+                    legal14.Rge = String.Empty
+                    legal14.Sec = String.Empty
+                    legal14.Custom1 = String.Empty
+                    legal14.Custom2 = String.Empty
+                    legal14.Custom3 = String.Empty
+                    lstLegals.Add(legal14)
 
                 End If
 
 
                 'Store in designated table
-                legals.StoreLegals(mLegals)
+                legals.StoreLegals(lstLegals)
 
             Else
                 ' The log line carries the three trimmed parts of the file number, so the source

@@ -16,7 +16,7 @@ Partial Public Class frmMain
         Dim daFrom As New Data.OleDb.OleDbDataAdapter
         Dim drFrom As Data.OleDb.OleDbDataReader
         Dim dtImport As New DataTable
-        Dim lngImportID As Integer
+        Dim lngDeptID As Integer
         Dim lstFrom As New List(Of Domain.Party)
         Dim lstTo As New List(Of Domain.Party)
 
@@ -40,7 +40,7 @@ Partial Public Class frmMain
             Department = cboDepartments.Text
             ' This department ID is passed with every fee number to GetDocID, so each document
             ' lookup is tied to the chosen department.
-            lngImportID = GetDepartmentID(conDest, Department)
+            lngDeptID = GetDepartmentID(conDest, Department)
 
             'Select all records from the appropriate table.
             SQL = "SELECT * FROM none_INST_Names"
@@ -73,7 +73,7 @@ Partial Public Class frmMain
 
                 'Retrieve basic client information.
                 DocumentNumber = Trim(drFrom("FeeNum"))
-                DocumentID = GetDocID(conDest, DocumentNumber, lngImportID)
+                DocumentID = GetDocID(conDest, DocumentNumber, lngDeptID)
                 ' A local declared inside a VB loop keeps its value from one pass to the next.
                 ' Resetting the IDs, names and types here keeps one row's values out of the next.
                 contactID2 = 0

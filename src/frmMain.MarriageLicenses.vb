@@ -26,10 +26,10 @@ Partial Public Class frmMain
         cmdCheck.Connection = conSrc
         cmdDest.Connection = conDest
 
-        Dim husbandParentsTable As DataTable
-        Dim wifeParentsTable As DataTable
-        Dim applicantParentsTable As DataTable
-        Dim applicantCoParentsTable As DataTable
+        Dim groomFathersTable As DataTable
+        Dim groomMothersTable As DataTable
+        Dim brideFathersTable As DataTable
+        Dim brideMothersTable As DataTable
         Dim row As DataRow
 
         ' Both joins are LEFT JOINs, so a custom row with no match in VS_Marriage or DOC still
@@ -66,7 +66,7 @@ Partial Public Class frmMain
             Dim issueDate As String
             Dim partyZip As String
             Dim filingDate As String
-            Dim court_type As String
+            Dim ceremony_type As String
             Dim birthCity As String
             Dim state As String
             Dim county As String
@@ -80,10 +80,10 @@ Partial Public Class frmMain
             Dim motherMiddle As String
             Dim motherLast As String
 
-            Dim ceremony_type_county As String
-            Dim ceremony_type_placement As String
-            Dim prev_res_street As String
-            Dim prev_res_city As String
+            Dim ceremony_county As String
+            Dim ceremony_city As String
+            Dim post_res_street As String
+            Dim post_res_city As String
 
             Dim docNum As String
 
@@ -143,62 +143,62 @@ Partial Public Class frmMain
 
             ' ======Religious or Civil =================================
 
-            court_type = ""
+            ceremony_type = ""
             If Not String.IsNullOrEmpty("Ceremony: Type (Religious or Civil)") Then
                 If Not IsDBNull(dr("Ceremony: Type (Religious or Civil)")) Then
-                    court_type = Trim(dr("Ceremony: Type (Religious or Civil)"))
+                    ceremony_type = Trim(dr("Ceremony: Type (Religious or Civil)"))
                 End If
             End If
 
             ' ======== Relationship =============================
-            Dim wasApplicantsRelated As String
+            Dim relationship As String
 
-            wasApplicantsRelated = ""
+            relationship = ""
             If Not String.IsNullOrEmpty("Relationship") Then
                 If Not IsDBNull(dr("Relationship")) Then
-                    wasApplicantsRelated = Trim(dr("Relationship"))
+                    relationship = Trim(dr("Relationship"))
                 End If
             End If
             ' Only the exact upper-case text "NONE" is blanked. The comparison is case-sensitive,
             ' so "None" or "none" is passed on to the cleaner unchanged.
-            If (String.IsNullOrEmpty(wasApplicantsRelated)) Or wasApplicantsRelated = "NONE" Then
-                wasApplicantsRelated = ""
+            If (String.IsNullOrEmpty(relationship)) Or relationship = "NONE" Then
+                relationship = ""
             End If
 
             ' ======= Ceremony COUNTY ==================================
 
-            ceremony_type_county = ""
+            ceremony_county = ""
             If Not String.IsNullOrEmpty("Ceremony: County") Then
                 If Not IsDBNull(dr("Ceremony: County")) Then
-                    ceremony_type_county = Trim(dr("Ceremony: County"))
+                    ceremony_county = Trim(dr("Ceremony: County"))
                 End If
             End If
 
             ' ======== Ceremony PLACE ==========================================
 
-            ceremony_type_placement = ""
+            ceremony_city = ""
             If Not String.IsNullOrEmpty("Ceremony: City, Village, or Town") Then
                 If Not IsDBNull(dr("Ceremony: City, Village, or Town")) Then
-                    ceremony_type_placement = Trim(dr("Ceremony: City, Village, or Town"))
+                    ceremony_city = Trim(dr("Ceremony: City, Village, or Town"))
                 End If
             End If
 
 
             ' ======= Post Marriage Street Address ====================
 
-            prev_res_street = ""
+            post_res_street = ""
             If Not String.IsNullOrEmpty("Post Marriage: Street Address") Then
                 If Not IsDBNull(dr("Post Marriage: Street Address")) Then
-                    prev_res_street = Trim(dr("Post Marriage: Street Address"))
+                    post_res_street = Trim(dr("Post Marriage: Street Address"))
                 End If
             End If
 
             ' ======== Post Marriage City =========================
 
-            prev_res_city = ""
+            post_res_city = ""
             If Not String.IsNullOrEmpty("Post Marriage: City") Then
                 If Not IsDBNull(dr("Post Marriage: City")) Then
-                    prev_res_city = Trim(dr("Post Marriage: City"))
+                    post_res_city = Trim(dr("Post Marriage: City"))
                 End If
             End If
 
@@ -230,12 +230,12 @@ Partial Public Class frmMain
             dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.Date, .FieldName = "MarriageDate", .SingleValue = effDate})
             dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.Date, .FieldName = "IssueDate", .SingleValue = issueDate})
             dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.Date, .FieldName = "RecordedDate", .SingleValue = filingDate})
-            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "CeremonyType", .SingleValue = court_type})
-            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "HowRelated", .SingleValue = wasApplicantsRelated})
-            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "CeremonyCounty", .SingleValue = ceremony_type_county})
-            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "CeremonyCity", .SingleValue = ceremony_type_placement})
-            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "ResidenceStreet", .SingleValue = prev_res_street})
-            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "ResidenceCity", .SingleValue = prev_res_city})
+            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "CeremonyType", .SingleValue = ceremony_type})
+            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "HowRelated", .SingleValue = relationship})
+            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "CeremonyCounty", .SingleValue = ceremony_county})
+            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "CeremonyCity", .SingleValue = ceremony_city})
+            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "ResidenceStreet", .SingleValue = post_res_street})
+            dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "ResidenceCity", .SingleValue = post_res_city})
             dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "ResidenceState", .SingleValue = state})
             dirtyLicenseFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "ResidenceZip", .SingleValue = partyZip})
 
@@ -359,13 +359,13 @@ Partial Public Class frmMain
 
             ' bride
             ' death, dissolution or invalidity
-            Dim reason_end_last_marriage_1 As String = ""
+            Dim reason_end_last_marriage As String = ""
             If Not String.IsNullOrEmpty("Bride: Last Marriage: Death, Dissolution or Invalidity") Then
                 If Not IsDBNull(dr("Bride: Last Marriage: Death, Dissolution or Invalidity")) Then
-                    reason_end_last_marriage_1 = Trim(dr("Bride: Last Marriage: Death, Dissolution or Invalidity"))
+                    reason_end_last_marriage = Trim(dr("Bride: Last Marriage: Death, Dissolution or Invalidity"))
                 End If
             End If
-            dirtyPartyFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "EndReason", .SingleValue = reason_end_last_marriage_1})
+            dirtyPartyFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "EndReason", .SingleValue = reason_end_last_marriage})
 
 
             ' bride
@@ -558,16 +558,16 @@ Partial Public Class frmMain
 
 
             ' convert applicant parents
-            applicantParentsTable = New DataTable
+            brideFathersTable = New DataTable
             ' Section 2 rows are read right after the bride is stored, so they are saved against
             ' the bride's partyId. Rows with rec_type 'F' are stored with parent Type 1, and 'M'
             ' rows with Type 2.
             sql = "SELECT * FROM VS_PARTY_PARENTS WHERE doc_no = " & docNumber & " AND section = 2 and rec_type = 'F'"
             cmdCheck.CommandText = sql
             daSrc.SelectCommand = cmdCheck
-            daSrc.Fill(applicantParentsTable)
+            daSrc.Fill(brideFathersTable)
 
-            For Each row In applicantParentsTable.Rows
+            For Each row In brideFathersTable.Rows
                 fatherLast = ""
                 fatherMiddle = ""
                 fatherFirst = ""
@@ -604,13 +604,13 @@ Partial Public Class frmMain
 
 
             ' convert applicant parents
-            applicantCoParentsTable = New DataTable
+            brideMothersTable = New DataTable
             sql = "SELECT * FROM VS_PARTY_PARENTS WHERE doc_no = " & docNumber & " AND section = 2 and rec_type = 'M'"
             cmdCheck.CommandText = sql
             daSrc.SelectCommand = cmdCheck
-            daSrc.Fill(applicantCoParentsTable)
+            daSrc.Fill(brideMothersTable)
 
-            For Each row In applicantCoParentsTable.Rows
+            For Each row In brideMothersTable.Rows
                 motherLast = ""
                 motherMiddle = ""
                 motherFirst = ""
@@ -705,13 +705,13 @@ Partial Public Class frmMain
 
             ' groom
             ' death, dissolution or invalidity
-            reason_end_last_marriage_1 = ""
+            reason_end_last_marriage = ""
             If Not String.IsNullOrEmpty("Groom: Last Marriage: Death, Dissolution or Invalidity") Then
                 If Not IsDBNull(dr("Groom: Last Marriage: Death, Dissolution or Invalidity")) Then
-                    reason_end_last_marriage_1 = Trim(dr("Groom: Last Marriage: Death, Dissolution or Invalidity"))
+                    reason_end_last_marriage = Trim(dr("Groom: Last Marriage: Death, Dissolution or Invalidity"))
                 End If
             End If
-            dirtyPartyFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "EndReason", .SingleValue = reason_end_last_marriage_1})
+            dirtyPartyFields.Add(New DirtyFieldData() With {.DataType = ConvertedDataType.String, .FieldName = "EndReason", .SingleValue = reason_end_last_marriage})
 
 
             ' groom
@@ -897,15 +897,15 @@ Partial Public Class frmMain
             partyId = Val(cmdDest.ExecuteScalar & "")
 
             ' convert applicant parents
-            husbandParentsTable = New DataTable
+            groomFathersTable = New DataTable
             ' Section 1 rows are read after the groom is stored and go to the groom's partyId. As
             ' for the bride, 'F' rows become Type 1 and 'M' rows Type 2.
             sql = "SELECT * FROM VS_PARTY_PARENTS WHERE doc_no = " & docNumber & " AND section = 1 and rec_type = 'F'"
             cmdCheck.CommandText = sql
             daSrc.SelectCommand = cmdCheck
-            daSrc.Fill(husbandParentsTable)
+            daSrc.Fill(groomFathersTable)
 
-            For Each row In husbandParentsTable.Rows
+            For Each row In groomFathersTable.Rows
                 fatherLast = ""
                 fatherMiddle = ""
                 fatherFirst = ""
@@ -938,13 +938,13 @@ Partial Public Class frmMain
 
 
             ' convert applicant parents
-            wifeParentsTable = New DataTable
+            groomMothersTable = New DataTable
             sql = "SELECT * FROM VS_PARTY_PARENTS WHERE doc_no = " & docNumber & " AND section = 1 and rec_type = 'M'"
             cmdCheck.CommandText = sql
             daSrc.SelectCommand = cmdCheck
-            daSrc.Fill(wifeParentsTable)
+            daSrc.Fill(groomMothersTable)
 
-            For Each row In wifeParentsTable.Rows
+            For Each row In groomMothersTable.Rows
                 motherLast = ""
                 motherMiddle = ""
                 motherFirst = ""
@@ -1040,9 +1040,9 @@ Partial Public Class frmMain
 
             ' ==== credentials stored at ========================
 
-            Dim credentials2 As String = ""
+            Dim official1Credentials As String = ""
             If Not IsDBNull(dr("Official 1: Credentials Stored At")) Then
-                credentials2 = Trim(dr("Official 1: Credentials Stored At"))
+                official1Credentials = Trim(dr("Official 1: Credentials Stored At"))
             End If
 
             ' ==== OFFICIAL 1 ===========================
@@ -1055,7 +1055,7 @@ Partial Public Class frmMain
                 cmdDest.Parameters.AddWithValue("@Name", official1Name)
                 cmdDest.Parameters.AddWithValue("@Title", official1Title)
                 cmdDest.Parameters.AddWithValue("@Street", official1Address)
-                cmdDest.Parameters.AddWithValue("@CredentialsRecorded", credentials2)
+                cmdDest.Parameters.AddWithValue("@CredentialsRecorded", official1Credentials)
                 cmdDest.ExecuteNonQuery()
                 cmdDest.Parameters.Clear()
             End If

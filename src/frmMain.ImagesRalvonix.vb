@@ -30,28 +30,28 @@ Partial Public Class frmMain
         Dim ImageFile As String
         Dim DocFolder As String
         Dim NewPath As String
-        Dim FileName As String
-        Dim fullImageFile As String
+        Dim revisionFolder As String
+        Dim sourceFolderPath As String
         Dim FullFileFolder As String
         Dim departmentFolder As String
-        Dim ImageDestFile As String
-        Dim DepFolder As String
+        Dim destFolder As String
+        Dim imageRoot As String
         Dim recordDate As Date
         Dim MoveLoc As String
-        Dim revFolder As String
+        Dim locationFolder As String
         Dim departmentName As String
         Dim revID As String
         Dim filePath As String
         Dim pageNumber As Integer
         Dim srcImages As String
         Dim pageNo As String
-        Dim fileName2 As String
+        Dim destFileName As String
 
         sqlQuery = "SELECT OptionValue FROM Options WHERE OptionKey = 'resource_path'"
         DbCommandDest.CommandText = sqlQuery
         ' The images root is the destination's resource_path option with "\Images\" appended.
         ' Destination paths below are built on it.
-        DepFolder = DbCommandDest.ExecuteScalar & "\Images\"
+        imageRoot = DbCommandDest.ExecuteScalar & "\Images\"
         ' Appending String.Empty turns a Nothing Text into "", so the empty check below catches
         ' both cases.
         departmentName = cboDepartments.Text & String.Empty
@@ -84,9 +84,9 @@ Partial Public Class frmMain
                 srcImages = srcImages & "\"
             End If
 
-            revFolder = String.Empty
+            locationFolder = String.Empty
             DocFolder = String.Empty
-            FileName = String.Empty
+            revisionFolder = String.Empty
             ImageFile = String.Empty
             pageNo = String.Empty
             pageNumber = 0
@@ -111,11 +111,11 @@ Partial Public Class frmMain
             ' Source layout is srcImages\<sub ID padded to 8>\<DocGUID>.FDD\<StorageRev padded to
             ' 8>.REV\Files\. For example, sub ID 12 and rev 3 give
             ' "00000012\...\00000003.REV\Files\".
-            revFolder = DbDataReaderSrc.Item("StorageRevLocationSubID").ToString
-            revFolder = revFolder.PadLeft(8, "0")
+            locationFolder = DbDataReaderSrc.Item("StorageRevLocationSubID").ToString
+            locationFolder = locationFolder.PadLeft(8, "0")
             DocFolder = Trim(DbDataReaderSrc.Item("DocGUID")) & ".FDD"
-            FileName = DbDataReaderSrc.Item("StorageRev").ToString
-            FileName = FileName.PadLeft(8, "0") & ".REV"
+            revisionFolder = DbDataReaderSrc.Item("StorageRev").ToString
+            revisionFolder = revisionFolder.PadLeft(8, "0") & ".REV"
 
             ' With no document number, documentID is 0. The row is therefore also logged below as
             ' having no document found.
@@ -127,7 +127,7 @@ Partial Public Class frmMain
                 WriteLogEntry("No Document number accompanying SourceFileName " & DbDataReaderSrc.Item("SourceFileName") & " PageNo " & DbDataReaderSrc.Item("PageNo"))
             End If
 
-            fullImageFile = srcImages & revFolder & "\" & DocFolder & "\" & FileName & "\Files\"
+            sourceFolderPath = srcImages & locationFolder & "\" & DocFolder & "\" & revisionFolder & "\Files\"
 
             ' A documentID of 0 or less means no matching document was found in the destination
             ' for this department.
@@ -136,58 +136,58 @@ Partial Public Class frmMain
                 ' The escaped backslashes become literal folder separators, giving
                 ' department\year\abbreviated month\day.
                 departmentFolder = departmentName & "\" & Format(recordDate, "yyyy\\MMM\\dd")
-                ImageDestFile = DepFolder & departmentFolder
-                Dim FullFileFolder1 As New DirectoryInfo(fullImageFile)
+                destFolder = imageRoot & departmentFolder
+                Dim sourceFolder As New DirectoryInfo(sourceFolderPath)
                 UpdateStatus("Converting images for doc " & Docnum, False)
-                If FullFileFolder1.Exists Then
+                If sourceFolder.Exists Then
 
                     ' Only the file whose name equals SourceFileName is handled. Exit For stops
                     ' the scan once it has been processed.
-                    For Each fullImageFile1 In FullFileFolder1.GetFiles("*.TIF")
+                    For Each sourceFile In sourceFolder.GetFiles("*.TIF")
                         ' The destination folder is created only when the source folder holds at
                         ' least one TIF.
-                        If Not Directory.Exists(ImageDestFile) Then
-                            Directory.CreateDirectory(ImageDestFile)
+                        If Not Directory.Exists(destFolder) Then
+                            Directory.CreateDirectory(destFolder)
                         End If
                         ' The target name is built from the document number and the padded page,
                         ' e.g. "A12-0007.tif". Rows with the same document and page map to the
                         ' same file.
-                        fileName2 = Docnum & "-" & pageNo & ".tif"
-                        If fullImageFile1.Name = ImageFile Then
-                            If System.IO.File.Exists(fullImageFile1.FullName) Then
+                        destFileName = Docnum & "-" & pageNo & ".tif"
+                        If sourceFile.Name = ImageFile Then
+                            If System.IO.File.Exists(sourceFile.FullName) Then
                                 ' There are three modes. Copy overwrites, copy-skip keeps any
                                 ' existing target, and otherwise the file is moved. A failed move
                                 ' leaves the source where it was.
                                 If radCopy.Checked Then
-                                    If System.IO.File.Exists(ImageDestFile + "\" & fileName2) Then
+                                    If System.IO.File.Exists(destFolder + "\" & destFileName) Then
                                         Try
                                             'overwrites file if it already exists
-                                            System.IO.File.Copy(fullImageFile1.FullName, ImageDestFile + "\" & fileName2, True)
+                                            System.IO.File.Copy(sourceFile.FullName, destFolder + "\" & destFileName, True)
                                         Catch ex As Exception
-                                            WriteLogEntry("Overwriting file " & fileName2 & " failed: " & ex.Message)
+                                            WriteLogEntry("Overwriting file " & destFileName & " failed: " & ex.Message)
                                             Exit For
                                         End Try
                                     Else
-                                        System.IO.File.Copy(fullImageFile1.FullName, ImageDestFile + "\" & fileName2, True)
+                                        System.IO.File.Copy(sourceFile.FullName, destFolder + "\" & destFileName, True)
                                     End If
                                 ElseIf radCopySkip.Checked Then
                                     Try
                                         'keeps any file with the same name in the folder and doesn't copy it over
-                                        System.IO.File.Copy(fullImageFile1.FullName, ImageDestFile + "\" & fileName2)
+                                        System.IO.File.Copy(sourceFile.FullName, destFolder + "\" & destFileName)
                                     Catch ex As Exception
-                                        WriteLogEntry(fileName2 & " image file already exists")
+                                        WriteLogEntry(destFileName & " image file already exists")
                                     End Try
                                 Else
                                     Try
                                         'moves the file into the destination folder
-                                        System.IO.File.Move(fullImageFile1.FullName, ImageDestFile + "\" & fileName2)
+                                        System.IO.File.Move(sourceFile.FullName, destFolder + "\" & destFileName)
                                     Catch ex As Exception
-                                        WriteLogEntry(fileName2 & " image file could not be moved: " & ex.Message)
-                                        If Not System.IO.File.Exists(ImageDestFile + "\" & fileName2) Then Exit For
+                                        WriteLogEntry(destFileName & " image file could not be moved: " & ex.Message)
+                                        If Not System.IO.File.Exists(destFolder + "\" & destFileName) Then Exit For
                                     End Try
                                 End If
                             Else
-                                WriteLogEntry(Docnum & "> File not found: " & fullImageFile1.FullName)
+                                WriteLogEntry(Docnum & "> File not found: " & sourceFile.FullName)
                             End If
 
                             ' A failed overwrite, or a failed move that left no target, registers
@@ -197,12 +197,12 @@ Partial Public Class frmMain
                                 Dim img = New ConversionStorage.Domain.Image()
                                 img.DocID = documentID
                                 img.RelativePath = departmentFolder
-                                img.FileName = fileName2
+                                img.FileName = destFileName
                                 img.PageNumber = pageNumber
 
                                 ConversionStorage.DataController.Images.StoreImage(img)
                             Catch e As Exception
-                                WriteLogEntry(fileName2 & " exception occurred working with image: " & e.Message)
+                                WriteLogEntry(destFileName & " exception occurred working with image: " & e.Message)
                             End Try
                             Exit For
 
